@@ -9,8 +9,7 @@ namespace WelnoVex.Flightsim.Common
 	{
 		public string Compile(string compilerPath, string xmlfilename)
 		{
-			// The trailing spaces become part of FileName, not the arguments.
-			string cmdLine = compilerPath + "  ";
+			string cmdLine = compilerPath;
 			
 			Process p = new Process();
 			p.EnableRaisingEvents = false;

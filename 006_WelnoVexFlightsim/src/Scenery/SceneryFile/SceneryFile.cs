@@ -206,7 +206,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 				}
 
 				Header.bglVersion = BitConverter.ToInt16(Data, 2);
-				if (Header.bglVersion != 0x19A2)
+				if (Header.bglVersion != 0x1992)
 				{
 					onLogEntry(0, string.Format("BGL Version Not Correct {0}", Header.bglVersion));
 					fs.Close();
