@@ -90,14 +90,14 @@ namespace WelnoVex.Flightsim.Common
 		/// An optional string is skipped when it is null, empty or "NOT_SET"; a required one is
 		/// always written.
 		/// </summary>
-		public void Attribute(string name, string value,bool optional)
+		public void Attribute(string name, string value,bool optional = false)
 		{
 			if (optional) if ((value==null)||(value.Length==0)) return;
 			if (optional & value=="NOT_SET") return;
 			output.Append(name+"=\""+value+"\"\r\n");
 		}
 
-		public void Attribute(string name, double value,string format,bool optional)
+		public void Attribute(string name, double value,string format,bool optional = false)
 		{
 			// An optional number is skipped when its value is zero, so a real zero cannot be
 			// written as optional.
@@ -105,7 +105,7 @@ namespace WelnoVex.Flightsim.Common
 			output.Append(name+"=\""+value.ToString(format,NumberFormatInfo.InvariantInfo)+"\"\r\n");
 		}
 
-		public void Attribute(string name, double value, bool optional)
+		public void Attribute(string name, double value, bool optional = false)
 		{
 			if (optional) if (value==0) return;
 			output.Append(name+"=\""+value.ToString(NumberFormatInfo.InvariantInfo)+"\"\r\n");
@@ -115,7 +115,7 @@ namespace WelnoVex.Flightsim.Common
 			if (optional) if (value==0) return;
 			output.Append(name+"=\""+value.ToString(format,NumberFormatInfo.InvariantInfo)+"\"\r\n");
 		}
-		public void Attribute(string name, float value, bool optional)
+		public void Attribute(string name, float value, bool optional = false)
 		{
 			if (optional) if (value==0) return;
 			output.Append(name+"=\""+value.ToString(NumberFormatInfo.InvariantInfo)+"\"\r\n");
@@ -125,7 +125,7 @@ namespace WelnoVex.Flightsim.Common
 			if (optional) if (value==0) return;
 			output.Append(name+"=\""+value.ToString(format,NumberFormatInfo.InvariantInfo)+"\"\r\n");
 		}
-		public void Attribute(string name, int value, bool optional)
+		public void Attribute(string name, int value, bool optional = false)
 		{
 			if (optional) if (value==0) return;
 			output.Append(name+"=\""+value.ToString(NumberFormatInfo.InvariantInfo)+"\"\r\n");

@@ -8,7 +8,7 @@ namespace WelnoVex.Flightsim.Types
 	/// </summary>
 	public class FSIdent
 	{
-		public FSIdent(bool shiftIt)
+		public FSIdent(bool shiftIt = false)
 		{
 			shifted = shiftIt;
 		}

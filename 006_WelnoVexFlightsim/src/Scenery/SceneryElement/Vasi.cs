@@ -6,7 +6,6 @@ using WelnoVex.Flightsim.Enumerations;
 using WelnoVex.Flightsim.Types;
 using WelnoVex.Flightsim.Scenery.SceneryObject;
 using WelnoVex.Flightsim.Scenery.SceneryFile;
-using Messages = WelnoVex.Flightsim.Common.ExceptionMessages;
 
 namespace WelnoVex.Flightsim.Scenery.SceneryElement
 {

@@ -1,6 +1,5 @@
 using System;
 using WelnoVex.Flightsim.Enumerations;
-using WelnoVex.Flightsim.Misc;
 using WelnoVex.Flightsim.Scenery.SceneryObject;
 using AirportRecord = WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord;
 

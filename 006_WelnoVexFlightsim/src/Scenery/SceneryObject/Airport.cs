@@ -251,7 +251,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         #endregion
         #endregion
         #region overriden methods
-        public override string Code(FSVersion compileVersion, SceneryFile.FileType fileType)
+        public override string Code(FSVersion compileVersion, FileType fileType)
         {
             XmlCode code = new XmlCode(false);
             XmlCode runway = new XmlCode(false);

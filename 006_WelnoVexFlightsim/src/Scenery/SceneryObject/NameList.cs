@@ -5,7 +5,6 @@ using WelnoVex.Flightsim.Types;
 using WelnoVex.Flightsim.Common;
 using WelnoVex.Flightsim.Scenery.SceneryFile;
 using WelnoVex.Flightsim.Enumerations;
-using Messages = WelnoVex.Flightsim.Common.ExceptionMessages;
 
 namespace WelnoVex.Flightsim.Scenery.SceneryObject
 {

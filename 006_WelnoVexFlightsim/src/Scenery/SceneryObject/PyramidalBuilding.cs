@@ -1,6 +1,5 @@
 using System;
 using WelnoVex.Flightsim.Types;
-using WelnoVex.RareWare;
 using WelnoVex.General;
 using WelnoVex.Flightsim.Enumerations;
 using WelnoVex.Flightsim.Scenery.SceneryFile;

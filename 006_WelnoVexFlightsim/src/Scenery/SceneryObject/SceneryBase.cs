@@ -7,9 +7,7 @@ using WelnoVex.General;
 using WelnoVex.Flightsim.Common;
 using WelnoVex.Flightsim.Types;
 using WelnoVex.Flightsim.Enumerations;
-using WelnoVex.Flightsim.FormatConversion;
 using WelnoVex.Flightsim.Scenery.SceneryFile;
-using WelnoVex.Flightsim.Scenery.Utility;
 
 
 namespace WelnoVex.Flightsim.Scenery.SceneryObject

@@ -1,5 +1,4 @@
 using System.Xml.Serialization;
-using welsaZa;
 
 namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord {
    /// <summary>

@@ -1,7 +1,6 @@
 using System;
 using WelnoVex.Flightsim.Types;
 using WelnoVex.General;
-using WelnoVex.RareWare;
 using WelnoVex.Flightsim.Enumerations;
 using WelnoVex.Flightsim.Common;
 using WelnoVex.Flightsim.Scenery.SceneryFile;

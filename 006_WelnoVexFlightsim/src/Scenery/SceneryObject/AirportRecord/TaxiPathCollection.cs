@@ -63,7 +63,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
             return xml.Output;
         }
 
-        public override WelnoVex.Flightsim.Scenery.SceneryFile.ObjectDraw Draw()
+        public override WelnoVex.Flightsim.Scenery.SceneryObject.ObjectDraw Draw()
         {
             throw new Exception("The method or operation is not implemented.");
         }

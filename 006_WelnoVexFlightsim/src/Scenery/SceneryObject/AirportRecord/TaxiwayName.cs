@@ -6,11 +6,8 @@ using WelnoVex.Flightsim.Scenery.SceneryFile;
 using WelnoVex.Flightsim.Scenery.SceneryObject;
 using System.Xml.Serialization;
 using System.ComponentModel;
-using WelnoVex.Flightsim.Data;
-using WelnoVex.Flightsim.Figment;
 using WelnoVex.General;
 using System.Data.SqlTypes;
-using Messages = WelnoVex.Flightsim.Common.ExceptionMessages;
 
 namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 {
