@@ -29,14 +29,14 @@ namespace TileStandIn
         public readonly int Port;
         readonly TcpListener listener;
         readonly RSA caKey = new RSACryptoServiceProvider(2048);
-        readonly byte[] caCert;
+        readonly string caName = "Tile stand-in CA " + Guid.NewGuid();
 
         public TileProxy(int port, string caFile)
         {
             listener = new TcpListener(IPAddress.Loopback, port);
             listener.Start();
             Port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            caCert = MakeCertificate("Tile stand-in CA", null, caKey);
+            byte[] caCert = MakeCertificate(caName, null, caKey);
             File.WriteAllText(caFile, "-----BEGIN CERTIFICATE-----\n" +
                 Convert.ToBase64String(caCert, Base64FormattingOptions.InsertLineBreaks) + "\n-----END CERTIFICATE-----\n");
             new Thread(() => { while (true) ThreadPool.QueueUserWorkItem(Serve, listener.AcceptTcpClient()); }) { IsBackground = true }.Start();
@@ -54,7 +54,7 @@ namespace TileStandIn
         {
             var builder = new X509CertificateBuilder(3);
             builder.SerialNumber = Guid.NewGuid().ToByteArray();
-            builder.IssuerName = "CN=Tile stand-in CA";
+            builder.IssuerName = "CN=" + caName;
             builder.SubjectName = "CN=" + name;
             builder.SubjectPublicKey = key;
             builder.NotBefore = DateTime.UtcNow.AddDays(-1);
