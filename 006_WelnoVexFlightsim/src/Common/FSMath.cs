@@ -199,9 +199,7 @@ namespace WelnoVex.Flightsim.Common
             fDeltaLon = (fX / equatorCircum) * 2 * Math.PI;
             fDeltaLon2 = (fY / clatCircum) * 2 * Math.PI;
 
-            // Longitude change is computed only when both offsets are non-zero, so a purely east
-            // offset with fY of 0 leaves longitude unchanged.
-            if ((fDeltaLon != 0) && (fDeltaLon2 != 0))
+            if (fDeltaLon != 0)
             {
                 fSOLInLat = Math.Sin(fwkLatr);
                 fCOLInLat = Math.Cos(fwkLatr);
