@@ -1,5 +1,6 @@
 // Example for the BGL library (006): decompiles one BGL scenery file to BglComp XML.
 // Usage: Bgl2Xml file.bgl [out.xml]   (the XML goes to file.bgl.xml when out.xml is left out)
+// sample.bgl beside this file is a small BGL file written by the tests' BglFile (tests/Flightsim.Tests).
 using System;
 using WelnoVex.Flightsim.Scenery.SceneryFile;
 
