@@ -5,6 +5,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml;
+using WelnoVex.Flightsim.Common;
 using WelnoVex.Flightsim.Enumerations;
 using WelnoVex.Flightsim.Scenery.SceneryFile;
 using WelnoVex.Flightsim.Scenery.SceneryObject;
@@ -13,7 +14,8 @@ using Xunit;
 
 namespace Flightsim.Tests
 {
-	/// <summary>Jobs 6-12 of the BGL library, run on files that BglFile writes.</summary>
+	/// <summary>Jobs 6-12 of the BGL library, run on files that BglFile writes; the XML follows DefinedUnits.</summary>
+	[Collection("DefinedUnits")]
 	public class BglJobTests : IDisposable
 	{
 		readonly string dir = Path.Combine(Path.GetTempPath(), "bgl-" + Guid.NewGuid().ToString("N"));
@@ -82,6 +84,7 @@ namespace Flightsim.Tests
 			Assert.Equal("A", Node(doc, apt + "/TaxiName[@index='0']/@name").Value);
 			Assert.Equal(20, Number(doc, apt + "/TaxiwayPath[@start='0']/@width"), 1);
 			Assert.Equal(3, doc.SelectNodes(apt + "/Aprons/Apron[@surface='ASPHALT']/Vertex").Count);
+			Assert.Null(Node(doc, apt + "/Approach[@type='ILS'][@runway='09']").Attributes["suffix"]);
 			Node(doc, apt + "/Ndb[@ident='TN']");
 			Node(doc, apt + "/Waypoint[@waypointIdent='WPT01']");
 			Node(doc, "/FSData/Vor[@ident='VTS'][@type='HIGH']/Dme");
@@ -92,6 +95,32 @@ namespace Flightsim.Tests
 			Assert.Equal(1.5, Number(doc, "/FSData/SceneryObject/LibraryObject[@name='{" + BglSample.LibraryGuid + "}']/@scale"), 3);
 			Assert.Equal(47.6, Number(doc, "/FSData/ExclusionRectangle/@latitudeMaximum"), 4);
 			Assert.Equal("TRUE", Node(doc, "/FSData/ExclusionRectangle/@excludeLibraryObjects").Value.ToUpper());
+			Assert.Equal(3048, Number(doc, "/FSData/Boundary[@type='CLASS_C']/BoundaryStart/@altitudeMaximum"), 1);
+			Assert.Equal(5000, Number(doc, "/FSData/Boundary/Circle/@radius"), 1);
+			Assert.Equal(3, doc.SelectNodes("/FSData/Geopol[@type='BOUNDARY']/Vertex").Count);
+			Assert.Equal(3, doc.SelectNodes("/FSData/Geopol[@type='COASTLINE']/Vertex").Count);
+		}
+
+		[Fact]
+		public void BoundaryAltitudesFollowTheAltitudeUnit()
+		{
+			string outfile = Path.Combine(dir, "out.xml");
+			try
+			{
+				DefinedUnits.Altitude = AltitudeUnits.Feet;
+				new SceneryFile(Save(BglSample.Full()), FileType.XML).Bgl2Xml(outfile);
+			}
+			finally
+			{
+				DefinedUnits.Altitude = AltitudeUnits.Meters;
+			}
+			XmlDocument doc = new XmlDocument();
+			doc.Load(outfile);
+			foreach (string element in new[] { "BoundaryStart", "Circle" })
+			{
+				Assert.Equal("1000.0F", Node(doc, "/FSData/Boundary/" + element + "/@altitudeMinimum").Value);
+				Assert.Equal("10000.0F", Node(doc, "/FSData/Boundary/" + element + "/@altitudeMaximum").Value);
+			}
 		}
 
 		[Theory]
@@ -238,7 +267,9 @@ namespace Flightsim.Tests
 			List<SceneryBase> airports = sf.List(SceneryObjectType.Airport);
 			Assert.Empty(airports.Single(a => ((Airport)a).ICAO == "AAAA").List(SceneryObjectType.TaxiwaySigns));
 			SceneryBase signs = Assert.Single(airports.Single(a => ((Airport)a).ICAO == "BBBB").List(SceneryObjectType.TaxiwaySigns));
-			Assert.Equal("Taxiway Sign  A", Assert.Single(signs.Items).Name);
+			TaxiwaySign sign = (TaxiwaySign)Assert.Single(signs.Items);
+			Assert.Equal("Taxiway Sign  A", sign.Name);
+			Assert.Equal(67.5, sign.Heading);
 		}
 
 		[Theory]

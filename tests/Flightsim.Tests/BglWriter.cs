@@ -69,21 +69,40 @@ namespace Flightsim.Tests
 	public class BglFile
 	{
 		readonly List<int> types = new List<int>();
-		readonly List<int> counts = new List<int>();
-		readonly List<byte[]> data = new List<byte[]>();
+		readonly List<byte[][]> records = new List<byte[][]>();
+		readonly List<bool> indexed = new List<bool>();
 
 		public int Magic = 0x19920201;
 		public int? SectionCount;
 		public byte[] Tail = new byte[0];
 
-		public BglFile Section(int type, params byte[][] records)
+		public BglFile Section(int type, params byte[][] records) { return Add(type, false, records); }
+
+		/// <summary>
+		/// A boundary or geopol section as the library reads one: the section entry points at a
+		/// 16-byte header and one (file offset, size) pair per record, and the records follow.
+		/// </summary>
+		public BglFile Indexed(int type, params byte[][] records) { return Add(type, true, records); }
+
+		BglFile Add(int type, bool index, byte[][] recs)
 		{
-			MemoryStream ms = new MemoryStream();
-			foreach (byte[] r in records) ms.Write(r, 0, r.Length);
 			types.Add(type);
-			counts.Add(records.Length);
-			data.Add(ms.ToArray());
+			indexed.Add(index);
+			records.Add(recs);
 			return this;
+		}
+
+		byte[] Data(int i, int pos)
+		{
+			Rec r = new Rec();
+			if (indexed[i])
+			{
+				int at = pos + 16 + 8 * records[i].Length;
+				r.Zero(16);
+				foreach (byte[] rec in records[i]) { r.I32(at).I32(rec.Length); at += rec.Length; }
+			}
+			foreach (byte[] rec in records[i]) r.B(rec);
+			return r.Raw();
 		}
 
 		public byte[] ToArray()
@@ -91,8 +110,12 @@ namespace Flightsim.Tests
 			int n = types.Count;
 			Rec f = new Rec().I32(Magic).I32(0x38).I32(0).I32(0).I32(0x08051803).I32(SectionCount ?? n).Zero(32);
 			int sub = 56 + 20 * n, pos = sub + 16 * n;
-			for (int i = 0; i < n; i++) f.I32(types[i]).I32(1).I32(1).I32(sub + 16 * i).I32(16);
-			for (int i = 0; i < n; i++) { f.I32(i).I32(counts[i]).I32(pos).I32(data[i].Length); pos += data[i].Length; }
+			List<byte[]> data = new List<byte[]>();
+			List<int> at = new List<int>();
+			for (int i = 0; i < n; i++) { at.Add(pos); data.Add(Data(i, pos)); pos += data[i].Length; }
+			for (int i = 0; i < n; i++)
+				f.I32(types[i]).I32(1).I32(1).I32(indexed[i] ? at[i] : sub + 16 * i).I32(indexed[i] ? 16 + 8 * records[i].Length : 16);
+			for (int i = 0; i < n; i++) f.I32(i).I32(records[i].Length).I32(at[i]).I32(data[i].Length);
 			foreach (byte[] d in data) f.B(d);
 			return f.B(Tail).Raw();
 		}

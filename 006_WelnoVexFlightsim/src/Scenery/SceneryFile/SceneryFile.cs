@@ -1183,7 +1183,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 							)
 		{
 			short recordType = BitConverter.ToInt16(rawData, pointer);
-            recordSize = rawData.Length - 1 - pointer;
+            recordSize = rawData.Length - pointer;
 
 			SDEScenery.NameList nameList = new SDEScenery.NameList("",
 				getRecordData(pointer, recordSize));

@@ -168,8 +168,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                                     Circle c1 = new Circle("", elementData, localPointer, this);
                                     // Circles take the boundary-wide altitude limits, since the
                                     // 10-byte element has no room for them.
-                                    c1.AltitudeMaximum = altitudeMaximum.Meters;
-                                    c1.AltitudeMinimum = altitudeMinimum.Meters;
+                                    c1.AltitudeMaximum = altitudeMaximum.Value;
+                                    c1.AltitudeMinimum = altitudeMinimum.Value;
                                     c1.MaximumAltitudeType = maximumAltitudeType;
                                     c1.MinimumAltitudeType = minimumAltitudeType;
                                     c1.Index = originIndex;
@@ -204,8 +204,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                                     bns.LongitudeMaximum = longitudeMaximum.Value;
                                     bns.LatitudeMinimum = latitudeMinimum.Value;
                                     bns.LatitudeMaximum = latitudeMaximum.Value;
-                                    bns.AltitudeMaximum = altitudeMaximum.Meters;
-                                    bns.AltitudeMinimum = altitudeMinimum.Meters;
+                                    bns.AltitudeMaximum = altitudeMaximum.Value;
+                                    bns.AltitudeMinimum = altitudeMinimum.Value;
                                     items.Add(bns);
                                     break;
                                 default:

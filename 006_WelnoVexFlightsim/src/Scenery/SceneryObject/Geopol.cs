@@ -80,9 +80,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             // the polygon type, so a vertex count above the 14-bit field cannot be read back.
             vertexCount = (int) BitMath.Unpack((int) x14, 0, 13);
             uint PolType = BitMath.Unpack((int) x14, 14, 15);
-            // Any type value other than 64 decodes as a coastline, so unknown codes are not kept
-            // distinct.
-            if (PolType == 64) geopolType = GeopolType.BOUNDARY;
+            // Type 1 (bit 14 set) is a boundary; any other value decodes as a coastline, so
+            // unknown codes are not kept distinct.
+            if (PolType == 1) geopolType = GeopolType.BOUNDARY;
                 else geopolType = GeopolType.COASTLINE;
             minLongitude.Bgl = BitConverter.ToInt32(rawdata, 8);
             minLatitude.Bgl = BitConverter.ToInt32(rawdata, 12);

@@ -109,7 +109,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			else
 				code.Attribute ("runway", this.runwayNumber.ToString (), false);
 			code.Attribute ("designator", this.runwayDesignator.ToString (), false);
-			code.Attribute ("suffix", suffix.ToString (), true);
+			if (suffix != '\0')
+				code.Attribute ("suffix", suffix.ToString (), true);
 			code.Attribute ("gpsOverlay", this.gpsOverlay, false);
 			code.Attribute ("fixType", this.fixType.ToString (), false);
 			code.Attribute ("fixRegion", this.fixRegion.ID, false);

@@ -13,8 +13,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 	public class Runway:SceneryBase 
 	{
 		#region Declarations
-		FSIdent primaryILSIdent=new FSIdent(true);
-		FSIdent secondaryILSIdent=new FSIdent(true);
+		FSIdent primaryILSIdent=new FSIdent(false);
+		FSIdent secondaryILSIdent=new FSIdent(false);
 
 		FSDimension runwayLength=new FSDimension();
 		FSDimension runwayWidth=new FSDimension();

@@ -108,9 +108,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			// 0.5, so 556.6 m east adds 556.6 / 55659.72, about 0.01 degrees.
 			this.longitude.Decimal = refLongitude.Decimal + 
 				(lonOffset / (111319.44444444444 * Math.Cos (FSConvert.DegreesToRadians (this.latitude.Decimal))));
-			// Heading is a fraction of a full turn out of 65536, and integer division truncates.
-			// 16384 gives 90, and 100 gives 0 because 36000 / 65536 is below 1.
-			this.heading = BitConverter.ToUInt16(rawdata, 8) * 360 / 65536;
+			// Heading is a fraction of a full turn out of 65536: 16384 gives 90, and 100 gives
+			// about 0.55.
+			this.heading = BitConverter.ToUInt16(rawdata, 8) * 360.0 / 65536;
 			this.size = (TaxiSignSize) rawdata[10];
 			int just = rawdata[11];
 			// Any byte outside 1..2 is clamped into that range, so 0 becomes 1 and values above 2
