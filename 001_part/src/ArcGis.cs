@@ -62,15 +62,16 @@ public abstract class ArcGis : TileServer.IServer
         string MyURL = URL[(X + Y) % 3] + T;
 
         bool Result;
+        HttpWebResponse Response = null;
 
         try
         {
-            HttpWebResponse Response = (HttpWebResponse)WebRequest.Create(MyURL).GetResponse();
+            Response = (HttpWebResponse)WebRequest.Create(MyURL).GetResponse();
             // Non-image responses, such as error pages, count as failure and nothing is written.
             if (Response.ContentType.IndexOf("image") > -1)
             {
-                Image MyImage = Image.FromStream(Response.GetResponseStream());
-                MyImage.Save(Filename);
+                using (Image MyImage = Image.FromStream(Response.GetResponseStream()))
+                    MyImage.Save(Filename);
                 Result = true;
             }
             else
@@ -78,15 +79,16 @@ public abstract class ArcGis : TileServer.IServer
                 Result = false;
             }
 
-            // Skipped when an exception is thrown above, so the response is only closed on the
-            // normal path.
-            Response.Close();
-
         }
         catch (Exception)
         {
             // Any failure, network, decoding or file save, is reported as false with no detail.
             Result = false;
+        }
+        finally
+        {
+            // Closed on every path, also when decoding or saving the image throws.
+            if (Response != null) Response.Close();
         }
 
         return Result;

@@ -44,8 +44,8 @@ Public MustInherit Class Yahoo
 
         ' This local shadows the URL field, so the field is read as Me.URL below.
         Dim URL As String
-        Dim Img As System.Drawing.Image
-        Dim Response As System.Net.HttpWebResponse
+        Dim Img As System.Drawing.Image = Nothing
+        Dim Response As System.Net.HttpWebResponse = Nothing
         Dim Request As System.Net.HttpWebRequest
         Dim ContentLength As Integer
         Dim TestX As Integer
@@ -89,11 +89,13 @@ Public MustInherit Class Yahoo
             Else
                 DownloadTile = False
             End If
-            'close the response
-            Response.Close()
         Catch ex As Exception
             'any download exceptions are ignored
             DownloadTile = False
+        Finally
+            'free the image and close the response, also when decoding or saving failed
+            If Img IsNot Nothing Then Img.Dispose()
+            If Response IsNot Nothing Then Response.Close()
         End Try
     End Function
 

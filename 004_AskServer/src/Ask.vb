@@ -19,22 +19,26 @@ Public MustInherit Class Ask
         ' URL(3).
         Dim Subserver As Integer = (X + Y) Mod 4
         Dim TotalURL As String = URL(Subserver) + PartialURL
+        Dim RS As System.Net.HttpWebResponse = Nothing
         Try
             Dim RQ As System.Net.HttpWebRequest = DirectCast(System.Net.WebRequest.Create(TotalURL), System.Net.HttpWebRequest)
-            Dim RS As System.Net.HttpWebResponse = DirectCast(RQ.GetResponse(), System.Net.HttpWebResponse)
+            RS = DirectCast(RQ.GetResponse(), System.Net.HttpWebResponse)
             ' Responses whose content type does not contain "image" are not saved and count as a
             ' failure.
             Dim ContentType As Integer = RS.ContentType.IndexOf("image")
             If ContentType > -1 Then
-                Dim BMP As Image = Image.FromStream(RS.GetResponseStream)
-                BMP.Save(Filename)
+                Using BMP As Image = Image.FromStream(RS.GetResponseStream)
+                    BMP.Save(Filename)
+                End Using
                 Result = True
             Else
                 Result = False
             End If
-            RS.Close()
         Catch ex As Exception
             Result = False
+        Finally
+            ' Closed on every path, also when decoding or saving the image throws.
+            If RS IsNot Nothing Then RS.Close()
         End Try
         Return Result
     End Function

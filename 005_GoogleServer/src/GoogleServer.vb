@@ -66,7 +66,7 @@ Public MustInherit Class Google
 
     Public Overridable Function DownloadTile(ByVal X As Int32, ByVal Y As Int32, ByVal Zoom As Int32, ByVal Filename As String) As Boolean Implements TileServer.IServer.DownloadTile
         Dim URLString, TilePart As String
-        Dim M As System.Drawing.Image
+        Dim M As System.Drawing.Image = Nothing
         Dim A, ServerNumber, Groesse As Int32
 
         ' Tiles per axis at this zoom are 2^(Zoom+1), and X and Y wrap into that range. At
@@ -83,9 +83,9 @@ Public MustInherit Class Google
         ServerNumber = (X + Y) Mod 4
         URLString = URL(ServerNumber) & TilePart
 
+        Dim MyResponse As Net.HttpWebResponse = Nothing
         Try
             Dim MyRequest As Net.HttpWebRequest
-            Dim MyResponse As Net.HttpWebResponse
             MyRequest = Net.HttpWebRequest.Create(URLString)
             MyRequest.UserAgent = "Mozilla/4.0 (compatible; MSIE 6.0;Windows NT 5.1"
 
@@ -101,9 +101,12 @@ Public MustInherit Class Google
             Else
                 DownloadTile = False
             End If
-            MyResponse.Close()
         Catch ex As Exception
             DownloadTile = False
+        Finally
+            ' The image is freed and the response closed, also when decoding or saving failed.
+            If M IsNot Nothing Then M.Dispose()
+            If MyResponse IsNot Nothing Then MyResponse.Close()
         End Try
     End Function
 
@@ -262,7 +265,7 @@ Public Class GoogleStreetMap
     ''' <returns>Boolean</returns>
     Public Overrides Function DownloadTile(ByVal X As Int32, ByVal Y As Int32, ByVal Zoom As Int32, ByVal Filename As String) As Boolean
         Dim URLString, TilePart As String
-        Dim M As System.Drawing.Image
+        Dim M As System.Drawing.Image = Nothing
         Dim A, ServerNumber, Groesse As Int32
 
         ' Wraps the same way as the base class, but the tile is addressed by plain X and Y.
@@ -279,9 +282,9 @@ Public Class GoogleStreetMap
         ServerNumber = (X + Y) Mod 4
         URLString = URL(ServerNumber) & TilePart
 
+        Dim MyResponse As Net.HttpWebResponse = Nothing
         Try
             Dim MyRequest As Net.HttpWebRequest
-            Dim MyResponse As Net.HttpWebResponse
             MyRequest = CType(Net.WebRequest.Create(URLString), Net.HttpWebRequest)
             MyRequest.UserAgent = "Mozilla/4.0 (compatible; MSIE 6.0;Windows NT 5.1"
 
@@ -295,9 +298,12 @@ Public Class GoogleStreetMap
             Else
                 DownloadTile = False
             End If
-            MyResponse.Close()
         Catch ex As Exception
             DownloadTile = False
+        Finally
+            ' The image is freed and the response closed, also when decoding or saving failed.
+            If M IsNot Nothing Then M.Dispose()
+            If MyResponse IsNot Nothing Then MyResponse.Close()
         End Try
 
     End Function

@@ -194,6 +194,15 @@ namespace Flightsim.Tests
 			Assert.Contains("Parsing test.xml", output);
 			Assert.Contains("Airport: 1", output);
 			Assert.Contains("Ndb: 1", output);
+
+			// A compiler that fills the error pipe before it closes its output still finishes.
+			File.WriteAllText(Path.Combine(dir, "noisy.sh"), "head -c 200000 /dev/zero | tr '\\000' e >&2\necho compiled\n");
+			string noisy = null;
+			System.Threading.Thread run = new System.Threading.Thread(() => noisy = new BglCompiler().Compile("/bin/sh", Path.Combine(dir, "noisy.sh"))) { IsBackground = true };
+			run.Start();
+			Assert.True(run.Join(TimeSpan.FromSeconds(30)), "the compiler run hangs");
+			Assert.Contains("compiled", noisy);
+			Assert.Contains(new string('e', 200000), noisy);
 		}
 
 		[Fact]
@@ -212,6 +221,10 @@ namespace Flightsim.Tests
 			Assert.Contains("ident=\"NT\"", xml);
 			Assert.DoesNotContain("sdeName", xml);
 			Assert.Contains("sdeInstance=\"" + ndb.InstanceID + "\"", sde);
+			SceneryBase lights = new SceneryFile(Save(BglSample.Full()), FileType.XML).AddItem("Airport").AddItem("ApronEdgeLights");
+			XmlDocument doc = new XmlDocument();
+			doc.LoadXml(lights.DisplayText(PrintTextType.SDE));
+			Assert.Equal(lights.InstanceID, doc.DocumentElement.GetAttribute("sdeInstance"));
 		}
 
 		[Fact]
@@ -228,9 +241,42 @@ namespace Flightsim.Tests
 			Assert.Contains("ExtrusionBridge", sf.Children(FSVersion.FSX).Split(','));
 			Assert.DoesNotContain("ExtrusionBridge", sf.Children(FSVersion.FS9).Split(','));
 			Assert.Contains("Runway", airport.Children(FSVersion.FS9).Split(','));
+			Assert.Equal("BiasVertex", sf.AddItem("WeatherTrigger").Children(FSVersion.FSX));
+			// Showing the tree keeps a child whose type the tree order does not list.
+			SceneryBase sign = sf.AddItem("TaxiwaySign");
+			Assert.Equal(3, sf.Tree.Nodes.Count);
+			Assert.Contains(sign, sf.Items);
 			Assert.True(sf.RemoveItem(airport));
 			Assert.Empty(sf.List(SceneryObjectType.Airport));
 			Assert.False(sf.RemoveItem(airport));
+		}
+
+		[Fact]
+		public void VorSkipsItsConeVolumeAndKeepsItsFlags()
+		{
+			BglFile file = new BglFile().Section(BglSample.VorIls, Rec.Id(0x13).I8(3).I8(0x11).Pos(47.6, 8.6).Alt(500)
+				.I32(114500000).F(200000).F(2).I32(Rec.Ident("VTS", true)).I32(Rec.RegionAirport("LS", ""))
+				.B(Rec.Id(0x17).F(1).F(2).Done()).B(Rec.Id(0x19).Text("TEST VOR").Done()).Done());
+
+			Vor vor = (Vor)Assert.Single(Decompiled(file).List(SceneryObjectType.Vor));
+
+			Assert.Equal("TEST VOR", vor.VorName);
+			Assert.True(vor.Nav);
+			vor.Nav = false;
+			Assert.False(vor.Nav);
+		}
+
+		[Fact]
+		public void ADisposedFileNoLongerLogsByteArrayErrors()
+		{
+			SceneryFile sf = new SceneryFile(Save(BglSample.Full()), FileType.XML);
+			int logged = 0;
+			sf.LogEntry += (s, e) => logged++;
+			sf.Dispose();
+
+			ByteArray.Get(new byte[2], 0, 4);
+
+			Assert.Equal(0, logged);
 		}
 
 		[Fact]

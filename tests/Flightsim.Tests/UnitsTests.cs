@@ -93,6 +93,28 @@ namespace Flightsim.Tests
         }
 
         [Fact]
+        public void DdmRoundTripsUnderACommaDecimalCulture()
+        {
+            System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+                FSLatitude lat = new FSLatitude();
+                lat.Decimal = 47.45;
+                lat.DDM = lat.DDM;
+                Assert.Equal(47.45, lat.Decimal, 1e-9);
+                FSLongitude lon = new FSLongitude();
+                lon.Decimal = -1.5;
+                lon.DDM = lon.DDM;
+                Assert.Equal(-1.5, lon.Decimal, 1e-9);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
+        [Fact]
         public void DdmBadOrdinalOrNoSpaceThrows()
         {
             FSLatitude lat = new FSLatitude();

@@ -29,9 +29,10 @@ namespace WelnoVex.Flightsim.Common
 			string results = "WelnoVex Scenery Design Engine Compiling\r\n";
 			results += "Using FSX BglComp....\r\n\r\n";
 			
-			// Stdout is read to the end before stderr. If the child fills the stderr pipe first,
-			// both sides can block.
-			results += outReader.ReadToEnd() + "\r\n\r\n" + errReader.ReadToEnd();
+			// Stderr is read in the background while stdout is read to the end, so a child that
+			// fills the stderr pipe first cannot block both sides.
+			System.Threading.Tasks.Task<string> errText = errReader.ReadToEndAsync();
+			results += outReader.ReadToEnd() + "\r\n\r\n" + errText.Result;
 			
 			results += "\r\n";
 			

@@ -68,8 +68,8 @@ namespace WelnoVex.Flightsim.Types
                 if (value.IndexOf(' ') != -1)
                 {
                     value = value.Substring(1);
-                    deg = Double.Parse(Common.NthField(value, " ", 1));
-                    min = Double.Parse(Common.NthField(value, " ", 2));
+                    deg = Double.Parse(Common.NthField(value, " ", 1), System.Globalization.NumberFormatInfo.InvariantInfo);
+                    min = Double.Parse(Common.NthField(value, " ", 2), System.Globalization.NumberFormatInfo.InvariantInfo);
 
                     this.latitude = sign * (deg + min / 60.0);
                 }

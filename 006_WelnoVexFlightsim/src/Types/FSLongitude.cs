@@ -80,8 +80,8 @@ namespace WelnoVex.Flightsim.Types {
 				// The ordinal letter is dropped, leaving "DDD MM.MMMMMM" for the field split.
 				value = value.Substring(1);
 
-				degrees = Convert.ToDouble(WelnoVex.General.Common.NthField(value," ",1));
-				minutes = Convert.ToDouble(WelnoVex.General.Common.NthField(value," ",2));
+				degrees = Convert.ToDouble(WelnoVex.General.Common.NthField(value," ",1),NumberFormatInfo.InvariantInfo);
+				minutes = Convert.ToDouble(WelnoVex.General.Common.NthField(value," ",2),NumberFormatInfo.InvariantInfo);
 				// The result is assigned to the field directly, skipping the range check in
 				// Decimal.
 				longitude = sign * (degrees + minutes/60);

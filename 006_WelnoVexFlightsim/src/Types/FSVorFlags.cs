@@ -49,12 +49,12 @@ namespace WelnoVex.Flightsim.Types
         }
 
         /// <summary>
-        /// The getter inverts bit 5, but the setter writes the value without inverting it.
+        /// NAV is the inverse of bit 5: the bit is cleared when the value is set to true.
         /// </summary>
         public bool NAV
         {
             get { return !flags.Get(data, 5); }
-            set { flags.Set(ref data, 5, value); }
+            set { flags.Set(ref data, 5, !value); }
         }
 
         #endregion .

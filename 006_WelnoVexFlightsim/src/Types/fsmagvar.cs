@@ -44,9 +44,8 @@ namespace WelnoVex.Flightsim.Types
 			get 
 			{
 				// A negative variation is shifted into range, for example -10 becomes 350. The
-				// shifted value is kept in the field.
-				if (magVar < 0) magVar += 360;
-				return (float)magVar;
+				// field keeps its signed value.
+				return (float)(magVar < 0 ? magVar + 360 : magVar);
 			}
 			set
 			{

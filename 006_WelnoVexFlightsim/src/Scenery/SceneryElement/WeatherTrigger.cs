@@ -25,6 +25,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement {
 			type = Enumerations.SceneryObjectType.WeatherTrigger;
 			Constructor( objectName );
 			compiler = SceneryFile.FSCompiler.BGLComp;
+			loadChildren();
 		}
 
 		protected override void loadChildren() {

@@ -80,8 +80,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 			isSortable = true;
 			loadChildren();
 
-			// The handler is registered on a static event, so every SceneryFile created this way
-			// stays registered.
+			// The handler is registered on a static event, so it is removed again at dispose.
 			FSCommon.ByteArray.RawDataError += new DecompileLogHandler(byteArray_Error);
 		}
 
@@ -1542,6 +1541,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					addedAirportData = null;
 					nameLists = null;
 					signs = null;
+					FSCommon.ByteArray.RawDataError -= new DecompileLogHandler(byteArray_Error);
 				}
 			}
 

@@ -303,6 +303,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                     case SceneryObjectType.DeleteRunway: delete.Include(compiledValue); break;
                     case SceneryObjectType.DeleteStart: delete.Include(compiledValue); break;
                     case SceneryObjectType.Runway: runway.Include(compiledValue); break;
+                    case SceneryObjectType.RunwayAlias: runway.Include(compiledValue); break;
                     case SceneryObjectType.Helipad: helipad.Include(compiledValue); break;
                     case SceneryObjectType.Start: start.Include(compiledValue); break;
                     case SceneryObjectType.Com: com.Include(compiledValue); break;

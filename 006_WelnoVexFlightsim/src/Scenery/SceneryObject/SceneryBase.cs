@@ -163,8 +163,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 
         /// <summary>
         /// Rebuilds items in the comma separated treeOrder sequence, name sorted within each type.
-        /// A child whose type is not listed in treeOrder is dropped from items, and a type listed
-        /// twice adds its children twice.
+        /// A child whose type is not listed in treeOrder is kept after the listed ones, and a type
+        /// listed twice adds its children twice.
         /// </summary>
         private void orderList()
         {
@@ -185,6 +185,10 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                             orderedList.Add(item);
                         }
                     }
+                }
+                foreach (SceneryBase item in items)
+                {
+                    if (!orderedList.Contains(item)) orderedList.Add(item);
                 }
 
                 items.Clear();

@@ -353,8 +353,12 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 			// the base class handles.
 			VorType = (VorType)rawdata[6];
 			// The object type is switched to Ils after the type byte is read, so later output and
-			// child handling treat the record as an ILS.
-			if (VorType == VorType.ILS) type = SceneryObjectType.Ils;
+			// child handling treat the record as an ILS; the child slots are loaded again for it.
+			if (VorType == VorType.ILS && type != SceneryObjectType.Ils) {
+				type = SceneryObjectType.Ils;
+				children.Clear();
+				loadChildren();
+			}
 			vorFlags.Bgl = rawdata[7];
 			longitude.Bgl = BitConverter.ToInt32(rawdata, 8);
 			latitude.Bgl = BitConverter.ToInt32(rawdata, 12);
@@ -450,9 +454,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 						offset += (int)subrecord_section_size - 6;
 						break;
 					case 23 : // 0x0017 - Cone Volume - not supported in this version - discard
-						break;
+						goto case 37;
 					case 24 : // 0x0018 - Approach Lights - not supported in this version - discard
-						break;
+						goto case 37;
 				}
 			} while (offset < rawdata.Length-1);
 			// The display name is the ident followed by the decoded name.

@@ -231,8 +231,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 				int recordnum = BitConverter.ToInt16 (rawdata, localPointer);
 				int subRecordSize = BitConverter.ToInt32 (rawdata, localPointer + 2);
 				localPointer += 6;
-				// An unrecognised id leaves the position 6 bytes further on, so the next header is
-				// read from inside the skipped record.
+				// An unrecognised id is skipped by its size; a size below 6 leaves the position just
+				// past the header.
 				switch (recordnum)
 				{
 					case 0x2D:
@@ -247,6 +247,10 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 						// The transition is passed its full sub-record, header included, so the
 						// position goes back 6 bytes and then advances by the whole size.
 						localPointer = analyzeTransitions (rawdata, localPointer - 6, subRecordSize);
+						break;
+
+					default:
+						localPointer += Math.Max (subRecordSize - 6, 0);
 						break;
 				}
 			}

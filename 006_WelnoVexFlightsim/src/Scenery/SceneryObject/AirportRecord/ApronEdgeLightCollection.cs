@@ -41,12 +41,12 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 		public override string Code(FSVersion compileVersion, FileType fileType) {
 			XmlCode xmlCode = new XmlCode(false);
 
-			// The opening tag is written as raw text rather than through OpenElement.
-			xmlCode.Include("<ApronEdgeLights>"); //Note this is not a typo in Microsoft code Apron is singular
+			xmlCode.OpenElement("ApronEdgeLights"); //Note this is not a typo in Microsoft code Apron is singular
 
 			if (fileType == FileType.SDE) {
 				xmlCode.Include(base.Code(compileVersion, fileType));
 			}
+			xmlCode.CloseAttribute();
 
 			foreach (SceneryBase scenery in items) {
 				xmlCode.Include(scenery.Code(compileVersion, fileType));

@@ -72,11 +72,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			xmltaxisign.Attribute("lat", this.latitude.Value, false);
 			xmltaxisign.Attribute ("lon", this.longitude.Value, false);
 			xmltaxisign.Attribute ("heading", this.heading, false);
-			// The stored label itself is escaped. The replacement text holds no angle brackets, so
-			// later Code calls leave it unchanged. Ampersands are not escaped.
-			this.label = this.label.Replace("<", "&lt;");
-			this.label = this.label.Replace(">", "&gt;");
-			xmltaxisign.Attribute ("label", this.label, false);
+			// Angle brackets are escaped in the written text only, the stored label keeps them.
+			// Ampersands are not escaped.
+			xmltaxisign.Attribute ("label", this.label.Replace("<", "&lt;").Replace(">", "&gt;"), false);
 			xmltaxisign.Attribute ("size", this.size.ToString (), false);
 			xmltaxisign.CloseElement ("justification", this.justification.ToString());
 			return xmltaxisign.Output;
