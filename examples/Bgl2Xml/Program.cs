@@ -1,4 +1,4 @@
-// Example for the BGL library (006): decompiles one BGL scenery file to BglComp XML.
+// Example for the BGL library (WelnoVex.Flightsim): decompiles one BGL scenery file to BglComp XML.
 // Usage: Bgl2Xml file.bgl [out.xml]   (the XML goes to file.bgl.xml when out.xml is left out)
 // sample.bgl beside this file is a small BGL file written by the tests' BglFile (tests/Flightsim.Tests).
 using System;

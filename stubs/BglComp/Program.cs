@@ -1,5 +1,5 @@
 // Stand-in for the flight simulator SDK's scenery compiler (XML to BGL), which BglCompiler.Compile
-// (006) runs as: compilerPath "file.xml". It cannot be had here. It only reads the XML file and
+// (WelnoVex.Flightsim) runs as: compilerPath "file.xml". It cannot be had here. It only reads the XML file and
 // reports what it read; it writes no BGL.
 using System;
 using System.Collections.Generic;

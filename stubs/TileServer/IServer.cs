@@ -1,4 +1,4 @@
-// Stand-in for the tile-server interface of the host program that loads the plug-ins (001, 003-005).
+// Stand-in for the tile-server interface of the host program that loads the plug-ins (ArcGis, YahooServer, AskServer, GoogleServer).
 // The host is not part of this project; this holds only the members the plug-ins implement.
 namespace TileServer
 {

@@ -1,4 +1,4 @@
-// Stand-in for the map tile servers that the tile-server plug-ins (001, 003-005) download from.
+// Stand-in for the map tile servers that the tile-server plug-ins (ArcGis, YahooServer, AskServer, GoogleServer) download from.
 // Those servers can't be reached here, so this is a small HTTP proxy on 127.0.0.1: the plug-ins
 // keep their own URLs and reach it through the default web proxy setting. It answers every tile
 // URL with a PNG image computed from the URL, and a URL with a negative number in its path or
