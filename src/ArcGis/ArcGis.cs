@@ -49,7 +49,7 @@ public abstract class ArcGis : TileServer.IServer
         Zoom++;
 
         // N is the tile count per axis at the shifted level, e.g. zoom 2 gives level 3 and N = 8.
-        int N = (int)(Math.Round(Math.Pow(2, Zoom)));
+        int N = (int)Math.Round(Math.Pow(2, Zoom));
         // Wraps coordinates into 0..N-1, e.g. X = 10 at N = 8 becomes 2. Negative input stays
         // negative under %.
         X = X % N;
@@ -114,7 +114,7 @@ public abstract class ArcGis : TileServer.IServer
         // Emits Zoom + 1 digits, from the largest half-size 2^Zoom down to 1.
         for (int Counter = Zoom; Counter >= 0; Counter--)
         {
-            int N = (int)(Math.Round(Math.Pow(2, Counter)));
+            int N = (int)Math.Round(Math.Pow(2, Counter));
 
             // X and Y are reduced by N whenever they fall in the right or lower half, so each step
             // tests the remainder.
