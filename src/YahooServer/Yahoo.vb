@@ -47,17 +47,17 @@ Public MustInherit Class Yahoo
         Dim Img As System.Drawing.Image = Nothing
         Dim Response As System.Net.HttpWebResponse = Nothing
         Dim Request As System.Net.HttpWebRequest
-        Dim ContentLength As Integer
-        Dim TestX As Integer
+        Dim ImageIndex As Integer
+        Dim TileCount As Integer
         Dim Name As String
 
         'get the number of tiles for the zoom level requested
         'yahoo seemed to be off by one on the zoom full image levels
-        TestX = 2 ^ (Zoom + 1)
+        TileCount = 2 ^ (Zoom + 1)
         ' Wraps X into 0 to 2^(Zoom+1)-1. For example, Zoom=2 with X=9 gives 1. A negative X stays
         ' negative under Mod.
-        X = X Mod TestX
-        Y = Y Mod TestX
+        X = X Mod TileCount
+        Y = Y Mod TileCount
 
         'get the tile name
         Name = Tilename(X, Y, Zoom)
@@ -72,10 +72,9 @@ Public MustInherit Class Yahoo
 
             'do the request
             Response = Request.GetResponse
-            ' This holds the position of "image" in the content type, not a length. A value of -1
-            ' means the reply is not an image and nothing is saved.
-            ContentLength = Response.ContentType.IndexOf("image")
-            If ContentLength > -1 Then
+            ' A value of -1 means the reply is not an image and nothing is saved.
+            ImageIndex = Response.ContentType.IndexOf("image")
+            If ImageIndex > -1 Then
                 'yahoo is sending a 0 length file when it shouldn't so no size check now
 
                 'create an image from the data stream
