@@ -11,9 +11,9 @@ Public MustInherit Class Ask
         Dim Result As Boolean
         ' Wraps X and Y into 2^(Zoom+1) tiles. For example, Zoom 2 gives 8, so X 10 becomes 2. Mod
         ' keeps the sign of X.
-        Dim Offset As Integer = CInt(2 ^ (Zoom + 1))
-        X = X Mod Offset
-        Y = Y Mod Offset
+        Dim TileCount As Integer = CInt(2 ^ (Zoom + 1))
+        X = X Mod TileCount
+        Y = Y Mod TileCount
         Dim PartialURL As String = Tilename(X, Y, Zoom)
         ' The same tile always maps to the same mirror, which spreads requests over URL(0) to
         ' URL(3).
@@ -25,8 +25,8 @@ Public MustInherit Class Ask
             RS = DirectCast(RQ.GetResponse(), System.Net.HttpWebResponse)
             ' Responses whose content type does not contain "image" are not saved and count as a
             ' failure.
-            Dim ContentType As Integer = RS.ContentType.IndexOf("image")
-            If ContentType > -1 Then
+            Dim ImageIndex As Integer = RS.ContentType.IndexOf("image")
+            If ImageIndex > -1 Then
                 Using BMP As Image = Image.FromStream(RS.GetResponseStream)
                     BMP.Save(Filename)
                 End Using
