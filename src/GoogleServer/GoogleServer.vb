@@ -67,14 +67,14 @@ Public MustInherit Class Google
     Public Overridable Function DownloadTile(ByVal X As Int32, ByVal Y As Int32, ByVal Zoom As Int32, ByVal Filename As String) As Boolean Implements TileServer.IServer.DownloadTile
         Dim URLString, TilePart As String
         Dim M As System.Drawing.Image = Nothing
-        Dim A, ServerNumber, Groesse As Int32
+        Dim ImageIndex, ServerNumber, Groesse As Int32
 
         ' Tiles per axis at this zoom are 2^(Zoom+1), and X and Y wrap into that range. At
         ' Zoom 2 there are 8 tiles, so an X of 9 becomes 1.
         Groesse = 2 ^ (Zoom + 1)
         X = X Mod Groesse
         Y = Y Mod Groesse
-        TilePart = (Tilename(X, Y, Zoom))
+        TilePart = Tilename(X, Y, Zoom)
 
         ' Spreads neighbouring tiles over the four mirrors, while a given tile always goes to
         ' the same one. For example, X=5 and Y=2 pick URL(3). All four URL slots must be set,
@@ -91,10 +91,10 @@ Public MustInherit Class Google
 
             MyResponse = CType(MyRequest.GetResponse, Net.HttpWebResponse)
             'Only Save JPG's if Returned content type is an image
-            A = MyResponse.ContentType.IndexOf("image")
+            ImageIndex = MyResponse.ContentType.IndexOf("image")
             ' A non-image reply writes no file and returns False. Image data that fails to
             ' decode throws and is caught below, so it also returns False.
-            If A > -1 Then
+            If ImageIndex > -1 Then
                 M = System.Drawing.Image.FromStream(MyResponse.GetResponseStream)
                 M.Save(Filename)
                 DownloadTile = True
@@ -266,7 +266,7 @@ Public Class GoogleStreetMap
     Public Overrides Function DownloadTile(ByVal X As Int32, ByVal Y As Int32, ByVal Zoom As Int32, ByVal Filename As String) As Boolean
         Dim URLString, TilePart As String
         Dim M As System.Drawing.Image = Nothing
-        Dim A, ServerNumber, Groesse As Int32
+        Dim ImageIndex, ServerNumber, Groesse As Int32
 
         ' Wraps the same way as the base class, but the tile is addressed by plain X and Y.
         ' The zoom parameter is 16 - Zoom, counting down from the maximum, so Zoom 5 is sent
@@ -290,8 +290,8 @@ Public Class GoogleStreetMap
 
             MyResponse = CType(MyRequest.GetResponse, Net.HttpWebResponse)
             'Only Save JPG's if Returned content type is an image
-            A = MyResponse.ContentType.IndexOf("image")
-            If A > -1 Then
+            ImageIndex = MyResponse.ContentType.IndexOf("image")
+            If ImageIndex > -1 Then
                 M = System.Drawing.Image.FromStream(MyResponse.GetResponseStream)
                 M.Save(Filename)
                 DownloadTile = True
