@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Threading
 Imports Xunit
 
-' Job 5: the program started beside a Tiles folder, on its own Xvfb display, with MONO_IOMAP=all as the README
+' The program started beside a Tiles folder, on its own Xvfb display, with MONO_IOMAP=all as the README
 ' starts it. A click on Start moves each tile of zoom above 3 found directly in Tiles/<folder>/ into its quadrant
 ' subfolders, leaves every other file, and the program ends by itself.
 Public Class TilesCacheTest
