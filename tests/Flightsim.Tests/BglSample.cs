@@ -13,7 +13,7 @@ namespace Flightsim.Tests
 			Geopol = 0x23, SceneryObject = 0x25, NameList = 0x27, Exclusion = 0x2E;
 		public static readonly Guid LibraryGuid = new Guid("01234567-89ab-cdef-0123-456789abcdef");
 
-		/// <summary>One file holding every item the decompile jobs read; the name list is its last record.</summary>
+		/// <summary>One file holding every item the decompile reads; the name list is its last record.</summary>
 		public static BglFile Full()
 		{
 			return new BglFile()

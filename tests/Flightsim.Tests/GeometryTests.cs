@@ -4,7 +4,7 @@ using Xunit;
 
 namespace Flightsim.Tests
 {
-    // Job 13 (FSMath). Expected values are worked out on a sphere by hand; distance tolerances
+    // FSMath. Expected values are worked out on a sphere by hand; distance tolerances
     // allow any earth radius from 6366.7 km (1' = 1 NM) to 6371 km.
     public class GeometryTests
     {

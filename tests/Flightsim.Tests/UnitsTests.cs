@@ -10,7 +10,7 @@ namespace Flightsim.Tests
     [CollectionDefinition("DefinedUnits", DisableParallelization = true)]
     public class DefinedUnitsCollection { }
 
-    // Job 14. BGL encodings per the BGL format: latitude 90 - raw * 180 / 2^29 (2^28 is the
+    // BGL encodings per the BGL format: latitude 90 - raw * 180 / 2^29 (2^28 is the
     // equator), longitude raw * 360 / (3 * 2^28) - 180, altitude in millimetres.
     [Collection("DefinedUnits")]
     public class UnitsTests

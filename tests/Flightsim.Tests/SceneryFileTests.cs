@@ -14,13 +14,13 @@ using Xunit;
 
 namespace Flightsim.Tests
 {
-	/// <summary>Jobs 6-12 of the BGL library, run on files that BglFile writes; the XML follows DefinedUnits.</summary>
+	/// <summary>SceneryFile decompiling, saving, compiling, showing and editing items, run on files that BglFile writes; the XML follows DefinedUnits.</summary>
 	[Collection("DefinedUnits")]
-	public class BglJobTests : IDisposable
+	public class SceneryFileTests : IDisposable
 	{
 		readonly string dir = Path.Combine(Path.GetTempPath(), "bgl-" + Guid.NewGuid().ToString("N"));
 
-		public BglJobTests() { Directory.CreateDirectory(dir); }
+		public SceneryFileTests() { Directory.CreateDirectory(dir); }
 		public void Dispose() { Directory.Delete(dir, true); }
 
 		string Save(BglFile file) { return file.Save(Path.Combine(dir, "sample.bgl")); }
