@@ -49,7 +49,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
         private ArrayList nameLists = new ArrayList();
         private ArrayList signs = new ArrayList();
 		private byte[] rawData;
-		private int p0;
+		private int entryOffset;
 		private FSEnums.FSVersion compileVersion;
         private FileType fileType = new FileType();
         private string fsxBglFilepath;
@@ -145,12 +145,12 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 			Decompile(DecompileType.Full);
 
 			FSCommon.XmlCode xmlCode;
-			FSGeneric.XMLFormat fsSKXMLFormatter;
+			FSGeneric.XMLFormat xmlFormatter;
 
-			buildXmlCode(out fsSKXMLFormatter, out xmlCode, Code(FSEnums.FSVersion.FSX, FileType.XML));
+			buildXmlCode(out xmlFormatter, out xmlCode, Code(FSEnums.FSVersion.FSX, FileType.XML));
 
 			TextWriter tw = new StreamWriter( outfile);
-			tw.Write(fsSKXMLFormatter.Format(xmlCode.Output, 3));
+			tw.Write(xmlFormatter.Format(xmlCode.Output, 3));
 			tw.Flush();
 			tw.Close();
 			
@@ -239,7 +239,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 
 				fs.Read(Data, 0, count);
 
-				p0 = 0;
+				entryOffset = 0;
 
 				for (int i = 0; i < Header.sectionCount; i ++)
 				{
@@ -247,14 +247,14 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 
 					// Layout of each 20-byte entry: type at +0, which is read again as the ID,
 					// subsection count at +8, file offset at +12 and size at +16.
-					sectionPointer.SectionType = (SceneryElementID) BitConverter.ToInt32(Data, p0);
-					sectionPointer.SectionID= BitConverter.ToInt32(Data, p0);
-					sectionPointer.subSectionCount = BitConverter.ToInt32(Data, p0 + 8);
-					sectionPointer.sectionOffset = BitConverter.ToInt32(Data, p0 + 12);
-					sectionPointer.sectionSize = BitConverter.ToInt32(Data, p0 + 16);
+					sectionPointer.SectionType = (SceneryElementID) BitConverter.ToInt32(Data, entryOffset);
+					sectionPointer.SectionID= BitConverter.ToInt32(Data, entryOffset);
+					sectionPointer.subSectionCount = BitConverter.ToInt32(Data, entryOffset + 8);
+					sectionPointer.sectionOffset = BitConverter.ToInt32(Data, entryOffset + 12);
+					sectionPointer.sectionSize = BitConverter.ToInt32(Data, entryOffset + 16);
 					SectionPointers.Add(sectionPointer);
 
-					p0 = p0 + 20;
+					entryOffset = entryOffset + 20;
 				}
 
 				foreach (SectionPointer sectionPointer in SectionPointers)
@@ -635,26 +635,26 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 			foreach (SceneryObject.AirportRecord.Runway runway in airport.Runways)
 			{
 
-				foreach (SceneryObject.Vor abvor in vors)
+				foreach (SceneryObject.Vor vor in vors)
 				{
 					id = airport.ICAO + runway.PrimaryRunwayID;
 
-					if (runway.PrimaryILSIdent == abvor.Ident || abvor.RunwayID == id)
+					if (runway.PrimaryILSIdent == vor.Ident || vor.RunwayID == id)
 					{
-						abvor.End = "PRIMARY";
-						abvor.Parent = runway;
-						runway.AddILS(abvor);
-						abvor.OnAirport = true;
+						vor.End = "PRIMARY";
+						vor.Parent = runway;
+						runway.AddILS(vor);
+						vor.OnAirport = true;
 					}
 
 					id = airport.ICAO + runway.SecondaryRunwayID; 
 
-					if (runway.SecondaryILSIdent == abvor.Ident || abvor.RunwayID == id)
+					if (runway.SecondaryILSIdent == vor.Ident || vor.RunwayID == id)
 					{
-						abvor.End = "SECONDARY";
-						abvor.Parent = runway;
-						runway.AddILS(abvor);
-						abvor.OnAirport = true;
+						vor.End = "SECONDARY";
+						vor.Parent = runway;
+						runway.AddILS(vor);
+						vor.OnAirport = true;
 					}
 				}
                 // Runways are moved from Runways into Items, then Runways is cleared. Calling this
@@ -734,9 +734,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 
 		void processGeneralSection(SectionPointer currentSection)
 		{
-			int p1 = currentSection.sectionOffset;
-			int lastPos = p1;
-			string sss = ".";
+			int headerPos = currentSection.sectionOffset;
+			int lastPos = headerPos;
+			string gapMark = ".";
 
 
 			// Each subsection header is 16 bytes: ID, record count, offset and size. Records are
@@ -746,10 +746,10 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 				GeneralSectionHeader currentSubSection = new GeneralSectionHeader();
 
 
-				currentSubSection.sectionID = BitConverter.ToInt32(rawData, p1);
-				currentSubSection.recordCount = BitConverter.ToInt32(rawData, p1 + 4);
-				currentSubSection.sectionOffset = BitConverter.ToInt32(rawData, p1 + 8);
-				currentSubSection.sectionSize = BitConverter.ToInt32(rawData, p1 + 12);
+				currentSubSection.sectionID = BitConverter.ToInt32(rawData, headerPos);
+				currentSubSection.recordCount = BitConverter.ToInt32(rawData, headerPos + 4);
+				currentSubSection.sectionOffset = BitConverter.ToInt32(rawData, headerPos + 8);
+				currentSubSection.sectionSize = BitConverter.ToInt32(rawData, headerPos + 12);
 
 
 
@@ -758,15 +758,15 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 				// so a subsection at 1300 is marked "X". The first subsection is never marked.
 				if (lastPos != currentSubSection.sectionOffset && i > 0)
 				{
-					sss = "X";
+					gapMark = "X";
 				}
 				else
 				{
-					sss = ".";
+					gapMark = ".";
 				}
 
 
-				StringBuilder outbuild = new StringBuilder(sss
+				StringBuilder outbuild = new StringBuilder(gapMark
 										  + FSCommon.FSFormat.Pad(currentSubSection.sectionOffset, -10, " "));
 				outbuild.Append(FSCommon.FSFormat.Pad(currentSubSection.sectionSize, -7, " "));
 				outbuild.Append(FSCommon.FSFormat.Pad(currentSubSection.recordCount, -4, " "));
@@ -776,18 +776,18 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 				lastPos = currentSubSection.sectionOffset + currentSubSection.sectionSize;
 
 
-				p1 = p1 + 16;
+				headerPos = headerPos + 16;
 
-				int p2 = currentSubSection.sectionOffset;
+				int recordPos = currentSubSection.sectionOffset;
 
-				processSelectedSection(currentSection, currentSubSection, ref p2);
+				processSelectedSection(currentSection, currentSubSection, ref recordPos);
 
 			
 				currentSection.mySections.Add(currentSubSection);
 			}
 		}
 
-		void processSelectedSection(SectionPointer currentSection, GeneralSectionHeader currentSubSection, ref int p2)
+		void processSelectedSection(SectionPointer currentSection, GeneralSectionHeader currentSubSection, ref int recordPos)
 		{
 			switch (currentSection.SectionType)
 			{
@@ -796,7 +796,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					{
 						for (int a = 0; a < currentSubSection.recordCount; a++)
 						{
-							p2 = processAirport(p2);
+							recordPos = processAirport(recordPos);
 						}
 					}
 					break;
@@ -806,7 +806,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					{
 						for (int a = 0; a < currentSubSection.recordCount; a++)
 						{
-							p2 = processVor(p2);
+							recordPos = processVor(recordPos);
 						}
 					}
 					break;
@@ -817,7 +817,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					{
 						for (int a = 0; a < currentSubSection.recordCount; a++)
 						{
-							p2 = processNdb(p2);
+							recordPos = processNdb(recordPos);
 						}
 					}
 					break;
@@ -827,7 +827,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					{
 						for (int a = 0; a < currentSubSection.recordCount; a++)
 						{
-							p2 = processMarker(p2);
+							recordPos = processMarker(recordPos);
 						}
 					}
 
@@ -837,7 +837,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					{
 						for (int a = 0; a < currentSubSection.recordCount; a++)
 						{
-							p2 = processWaypoint(p2);
+							recordPos = processWaypoint(recordPos);
 						}
 					}
 					break;
@@ -847,7 +847,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					{
 						for (int a = 0; a < currentSubSection.recordCount; a++)
 						{
-							p2 = this.processSceneryObject(p2);
+							recordPos = this.processSceneryObject(recordPos);
 						}
 					}
 					break;
@@ -855,7 +855,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 				case SceneryElementID.NameList:
 					if (sectionFlags.Airports || sectionFlags.NameLists)
 					{
-						p2 = this.processNamelist(p2);
+						recordPos = this.processNamelist(recordPos);
 					}
 					break;
 
@@ -863,7 +863,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 
 					if (sectionFlags.Models)
 					{
-						p2 = processModelData(currentSubSection, p2);
+						recordPos = processModelData(currentSubSection, recordPos);
 					}
 					break;
 
@@ -872,17 +872,17 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					{
 						for (int a = 0; a < currentSubSection.recordCount; a++)
 						{
-							p2 = this.processExclude(p2);
+							recordPos = this.processExclude(recordPos);
 						}
 					}					
 					break;
 				// Index records are skipped at 12 bytes each without being parsed. Example: 5
-				// records advance p2 by 60.
+				// records advance recordPos by 60.
 				case SceneryElementID.VorIcaoIndex:
 				{
 					for (int a = 0; a < currentSubSection.recordCount; a++)
 					{
-						p2 = p2 + 12;
+						recordPos = recordPos + 12;
 					}
 
 				
@@ -892,7 +892,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 				{
 					for (int a = 0; a < currentSubSection.recordCount; a++)
 					{
-						p2 = p2 + 12;
+						recordPos = recordPos + 12;
 					}
 				
 					break;
@@ -913,17 +913,17 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 		/// a data offset relative to the subsection start, then a size. The return value skips the
 		/// whole subsection by its declared size, whatever the entries cover.
 		/// </summary>
-		int processModelData(GeneralSectionHeader currentSubSection, int p2) 
+		int processModelData(GeneralSectionHeader currentSubSection, int subsectionStart) 
 		{
 			int toadd = currentSubSection.sectionSize;
 
-			int block = p2;
+			int block = subsectionStart;
 
 			for (int a = 0; a < currentSubSection.recordCount; a++)
 			{
 
 				Guid modelGuid = new System.Guid(getRecordData(block, 16));
-				int pos = BitConverter.ToInt32(rawData, block + 16) + p2;
+				int pos = BitConverter.ToInt32(rawData, block + 16) + subsectionStart;
 				int size = BitConverter.ToInt32(rawData, block + 20);
 				SDEScenery.Model model = new SDEScenery.Model("", 
 					getRecordData(pos, size), offset + pos, this);
@@ -935,9 +935,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 				block = block + 24;
 			}
 						
-			p2 = p2 + toadd;
+			subsectionStart = subsectionStart + toadd;
 
-			return p2;
+			return subsectionStart;
 		}
 
 		/// <summary>
@@ -1283,39 +1283,39 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 
             foreach (SDEScenery.SceneryBase sceneryObject in items)
             {
-                string b = sceneryObject.Code(compileVersion, fileType);
+                string code = sceneryObject.Code(compileVersion, fileType);
                 switch (sceneryObject.Type)
                 {
                     case FSEnums.SceneryObjectType.Airport:
-                        airports.Include(b);
+                        airports.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.Vor:
-                        vors.Include(b);
+                        vors.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.Ndb:
-                        ndbs.Include(b);
+                        ndbs.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.Marker:
-                        markers.Include(b);
+                        markers.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.Boundary:
-                        boundaries.Include(b);
+                        boundaries.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.Waypoint:
-                        waypoints.Include(b);
+                        waypoints.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.Geopol:
-                        geopols.Include(b);
+                        geopols.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.ExclusionRectangle:
-                        exclusions.Include(b);
+                        exclusions.Include(code);
                         break;
 
                     case FSEnums.SceneryObjectType.ModelData:
-                        models.Include(b);
+                        models.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.TimeZone:
-                        timeZones.Include(b);
+                        timeZones.Include(code);
                         break;
                     case FSEnums.SceneryObjectType.Beacon:
                     case FSEnums.SceneryObjectType.Effect:
@@ -1326,7 +1326,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
                     case FSEnums.SceneryObjectType.Windsock:
                     case FSEnums.SceneryObjectType.TaxiwaySign:
                     case FSEnums.SceneryObjectType.SceneryObject:
-                        sceneryObjects.Include(b);
+                        sceneryObjects.Include(code);
                         break;
                     default:
                         throw new Exception(string.Format("Unexpected Type {0} found in Scenery Compile", sceneryObject.Type));
@@ -1376,12 +1376,12 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
             name = name.Replace('&', '_');
 			
 
-			FSGeneric.XMLFormat fsSKXMLFormat = new FSGeneric.XMLFormat();
+			FSGeneric.XMLFormat xmlFormatter = new FSGeneric.XMLFormat();
 			FSCommon.XmlCode xmlCode = new FSCommon.XmlCode(true);
 
 			
 
-			buildXmlCode(out fsSKXMLFormat, out xmlCode, source);
+			buildXmlCode(out xmlFormatter, out xmlCode, source);
 
 			string outfile = string.Empty;
 
@@ -1396,7 +1396,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					outfile = path + name + xml;
 
 					TextWriter tw = new StreamWriter( outfile);
-					tw.Write(fsSKXMLFormat.Format(xmlCode.Output, 3));
+					tw.Write(xmlFormatter.Format(xmlCode.Output, 3));
 					tw.Flush();
 					tw.Close();
 					// After the XML is written, control falls through to the SDE case so the
