@@ -375,7 +375,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 			{
                 onProgressEvent(0, Header.sectionCount, i, "Sections");
 
-				SectionPointer sectionPointer = (SectionPointer) this.SectionPointers[i];
+				SectionPointer sectionPointer = this.SectionPointers[i];
 
 				if (sectionPointer.SectionType  == SceneryElementID.Boundary 
 					|| sectionPointer.SectionType == SceneryElementID.Geopol)
@@ -404,7 +404,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 		}
 
         /// <summary>
-        /// The order of the loops sets the order of items. Each work list is cleared after copying,
+        /// The order of the loops sets the order of items. Each work list except bridges is cleared after copying,
         /// so a second call adds nothing new from those lists. Vors, NDBs and waypoints attached to
         /// an airport are left out here because they are reached through their airport.
         /// </summary>
@@ -1034,8 +1034,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 		/// </summary>
 		int processSceneryObject(int pointer)
 		{
-			int objType = (int) BitConverter.ToInt16(rawData, pointer);
-			int objectSize = (int) BitConverter.ToInt16(rawData, pointer + 2);
+			int objType = BitConverter.ToInt16(rawData, pointer);
+			int objectSize = BitConverter.ToInt16(rawData, pointer + 2);
 
 			// Types 14 and 5 become taxi sign groups. Type 18 is a bridge and goes straight into
 			// items instead of a work list.
@@ -1061,7 +1061,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 
 				if (pos < rawData.Length)
 				{
-					int objType2 = (int) BitConverter.ToInt16(rawData, pos);
+					int objType2 = BitConverter.ToInt16(rawData, pos);
 
 					// A record of type 0x1000 or 0x1002 that directly follows the object is
 					// treated as part of it, together with an optional 0x1001 or 0x1003 record
@@ -1069,15 +1069,15 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 					if (objType2 == 0x1000 || objType2 == 0x1002)
 					{
 						pos = pos + 4;
-						int size1 = (int) BitConverter.ToInt16(rawData, pos + 2);
+						int size1 = BitConverter.ToInt16(rawData, pos + 2);
 						pos = pos + size1;
 
-						int objType3 = (int) BitConverter.ToInt16(rawData, pos);
+						int objType3 = BitConverter.ToInt16(rawData, pos);
 						int size2 = 0;
 
 						if (objType3 == 0x1001 || objType3 == 0x1003)
 						{
-							size2 = (int) BitConverter.ToInt16(rawData, pos + 2);
+							size2 = BitConverter.ToInt16(rawData, pos + 2);
 							pos = pos + size2;
 						}
 
@@ -1514,7 +1514,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
 		}
 
 		/// <summary>
-		/// Setting the lists to null means that any method using them after disposal will throw.
+		/// Setting the lists other than excludes to null means that any method using them after disposal will throw.
 		/// </summary>
 		protected override void dispose(bool disposing)
 		{
