@@ -249,7 +249,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryFile
                     return new UnknownObject(newName, rawdata, offset, parent);
                 // Any name not listed here throws, so a new type needs its own case added.
                 default:
-                    throw (new System.Exception("Object type " + newType + " not recognized.  It may not be implemented in this build."));
+                    throw new System.Exception("Object type " + newType + " not recognized.  It may not be implemented in this build.");
 
             }
         }
