@@ -21,7 +21,7 @@ namespace WelnoVex.Flightsim.Common
             double course = Math.Atan2(Math.Sin(lng1 - lng2) * Math.Cos(lat2), Math.Cos(lat1) * Math.Sin(lat2) - Math.Sin(lat1) * Math.Cos(lat2) * Math.Cos(lng1 - lng2));
 
             double a, b;
-            b = (2.0 * Math.PI);
+            b = 2.0 * Math.PI;
             // Wraps the atan2 result from -pi..pi into 0..2pi, so a course of -90 degrees becomes
             // 270.
             a = course - b * Math.Floor(course / b);
@@ -42,8 +42,8 @@ namespace WelnoVex.Flightsim.Common
             double lat2 = Math.Asin(Math.Sin(lat1) * Math.Cos(dRad) + Math.Cos(lat1) * Math.Sin(dRad) * Math.Cos(bRad));
             double lng2 = Math.Atan2(Math.Sin(bRad) * Math.Sin(dRad) * Math.Cos(lat1), Math.Cos(dRad) - Math.Sin(lat1) * Math.Sin(lat2));
             double clng2, a, b;
-            a = (lng1 - lng2 + Math.PI);
-            b = (2.0 * Math.PI);
+            a = lng1 - lng2 + Math.PI;
+            b = 2.0 * Math.PI;
             // Normalises longitude into -pi..pi so results near the antimeridian stay in range.
             clng2 = a - b * Math.Floor(a / b) - Math.PI;
 
@@ -55,7 +55,7 @@ namespace WelnoVex.Flightsim.Common
         }
 
         /// <summary>
-        /// Corrects only one wrap, so inputs of -360 or below, or 720 or above, stay out of range.
+        /// Corrects only one wrap, so inputs below -360 or above 720 stay out of range.
         /// </summary>
         public static double boxBearing(double bearing)
         {
@@ -116,8 +116,8 @@ namespace WelnoVex.Flightsim.Common
             // Extremes start at the opposite limits so the first point always replaces them.
             double topLat = -90;
             double botLat = 90;
-            double leftLon = -180;
-            double rightLon = 180;
+            double maxLon = -180;
+            double minLon = 180;
 
             for (int i = 0, count = polyPoints.Length - 1; i <= count; i++)
             {
@@ -125,33 +125,31 @@ namespace WelnoVex.Flightsim.Common
                     topLat = polyPoints[i].Latitude.Decimal;
                 if (polyPoints[i].Latitude.Decimal < botLat)
                     botLat = polyPoints[i].Latitude.Decimal;
-                // "leftLon" collects the maximum longitude and "rightLon" the minimum; they are
-                // swapped again when assigned below.
-                if (polyPoints[i].Longitude.Decimal > leftLon)
-                    leftLon = polyPoints[i].Longitude.Decimal;
-                if (polyPoints[i].Longitude.Decimal < rightLon)
-                    rightLon = polyPoints[i].Longitude.Decimal;
+                if (polyPoints[i].Longitude.Decimal > maxLon)
+                    maxLon = polyPoints[i].Longitude.Decimal;
+                if (polyPoints[i].Longitude.Decimal < minLon)
+                    minLon = polyPoints[i].Longitude.Decimal;
             }
             topLeft.Latitude.Decimal = topLat;
-            topLeft.Longitude.Decimal = rightLon;
+            topLeft.Longitude.Decimal = minLon;
 
             bottomRight.Latitude.Decimal = botLat;
-            bottomRight.Longitude.Decimal = leftLon;
+            bottomRight.Longitude.Decimal = maxLon;
         }
 
         public static double boxArea(FSPoint topLeft, FSPoint bottomRight)
         {
             // Builds the other two corners so each side length can be measured from topLeft.
-            FSPoint BR = new FSPoint();
-            BR.Latitude.Decimal = topLeft.Latitude.Decimal;
-            BR.Longitude.Decimal = bottomRight.Longitude.Decimal;
+            FSPoint topRight = new FSPoint();
+            topRight.Latitude.Decimal = topLeft.Latitude.Decimal;
+            topRight.Longitude.Decimal = bottomRight.Longitude.Decimal;
 
-            FSPoint TL = new FSPoint();
-            TL.Latitude.Decimal = bottomRight.Latitude.Decimal;
-            TL.Longitude.Decimal = topLeft.Longitude.Decimal;
+            FSPoint bottomLeft = new FSPoint();
+            bottomLeft.Latitude.Decimal = bottomRight.Latitude.Decimal;
+            bottomLeft.Longitude.Decimal = topLeft.Longitude.Decimal;
 
-            double dim1 = FSMath.Distance(topLeft, BR); // The length between the top-left fix and the bottom-right fix mapped onto the top left fix
-            double dim2 = FSMath.Distance(topLeft, TL); // The length between the top-left fix and the bottom-right fix mapped onto the bottom right fix
+            double dim1 = FSMath.Distance(topLeft, topRight); // The length between the top-left fix and the bottom-right fix mapped onto the top left fix
+            double dim2 = FSMath.Distance(topLeft, bottomLeft); // The length between the top-left fix and the bottom-right fix mapped onto the bottom right fix
 
             // Area in square meters as a flat rectangle of great-circle side lengths.
             return dim1 * dim2;
@@ -187,7 +185,7 @@ namespace WelnoVex.Flightsim.Common
             double fSOLInLat;
             double fCOLInLat;
             double fArg;
-            double fDeltaLon2;
+            double fDeltaLat;
             double fTargetLon;
             double fLonChange;
 
@@ -197,7 +195,7 @@ namespace WelnoVex.Flightsim.Common
             // We first calculate the angular change to move the requested number of
             // meters north/east 
             fDeltaLon = (fX / equatorCircum) * 2 * Math.PI;
-            fDeltaLon2 = (fY / clatCircum) * 2 * Math.PI;
+            fDeltaLat = (fY / clatCircum) * 2 * Math.PI;
 
             if (fDeltaLon != 0)
             {
@@ -230,7 +228,7 @@ namespace WelnoVex.Flightsim.Common
                 fLonChange = 0;
 
             // We now have our Latitude in radians so add our radian change
-            fTargetLat = fwkLatr + fDeltaLon2;
+            fTargetLat = fwkLatr + fDeltaLat;
 
             // and determine the direction for our Longitude           
             if (fDeltaLon > 0)
