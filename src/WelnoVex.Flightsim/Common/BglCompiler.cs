@@ -9,11 +9,9 @@ namespace WelnoVex.Flightsim.Common
 	{
 		public string Compile(string compilerPath, string xmlfilename)
 		{
-			string cmdLine = compilerPath;
-			
 			Process p = new Process();
 			p.EnableRaisingEvents = false;
-			p.StartInfo.FileName = cmdLine;
+			p.StartInfo.FileName = compilerPath;
 			// The path is quoted so file names containing spaces stay a single argument.
 			p.StartInfo.Arguments = "\"" + xmlfilename + "\"";
 			p.StartInfo.UseShellExecute = false;
