@@ -97,7 +97,7 @@ namespace WelnoVex.Flightsim.Enumerations {
 
    /// <summary>
    /// The values are the simulator versions; SceneryBase compares them with the minimum version of
-   /// each offset (9 or 10).
+   /// each child type (9 or 10).
    /// </summary>
    public enum FSVersion {
       UNKNOWN = 0,
