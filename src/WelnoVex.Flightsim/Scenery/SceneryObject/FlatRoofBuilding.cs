@@ -99,7 +99,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         {
             base.Decompile(rawdata);
 
-            this.scale = BitConverter.ToSingle(this.b, 0);
+            this.scale = BitConverter.ToSingle(this.rawBytes, 0);
             this.roofType = (BuildingRoof)BitConverter.ToInt16(rawdata, 8);
             this.sizeX.Meters = BitConverter.ToInt16(rawdata, 10);
             this.sizeZ.Meters = BitConverter.ToInt16(rawdata, 12);

@@ -113,7 +113,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 		public override void Decompile(byte[] rawdata)
 		{
 			base.Decompile(rawdata);
-			scale = BitConverter.ToSingle(b,0);
+			scale = BitConverter.ToSingle(rawBytes,0);
 			buildingSides = rawdata[10];
 			smoothing = rawdata[11] != 0;
 			sizeX.Meters = BitConverter.ToInt16(rawdata,12);

@@ -248,7 +248,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 		public override void Decompile(byte[] rawdata)
 		{
 			base.Decompile(rawdata);
-			scale = BitConverter.ToSingle(b,0);
+			scale = BitConverter.ToSingle(rawBytes,0);
 			// These offsets follow the field order in the binary record, which differs from the
 			// order of the XML attributes. Keep the two lists separate when editing either one.
 			sizeX.Meters = BitConverter.ToInt16(rawdata,10);

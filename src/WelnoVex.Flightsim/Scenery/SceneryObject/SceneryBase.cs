@@ -395,7 +395,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                 if (disposing)
                 {
                     // Dispose managed resources.
-                    b = null;
+                    rawBytes = null;
                     // Children are disposed before the list is cleared, so the whole subtree is
                     // released from the root down.
                     foreach (SceneryBase baseObject in this.Items)
@@ -563,8 +563,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         [Browsable(false)]
         public byte[] RawData
         {
-            get { return b; }
-            set { b = value; }
+            get { return rawBytes; }
+            set { rawBytes = value; }
         }
 
         [Browsable(false)]
@@ -589,7 +589,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         #endregion
 
         #region Protected member variables -----------------------------------------
-        protected byte[] b;
+        protected byte[] rawBytes;
         protected string name;
         protected string comment = string.Empty;
         protected SceneryObjectType type;

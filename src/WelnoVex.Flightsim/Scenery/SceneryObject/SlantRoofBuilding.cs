@@ -70,7 +70,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 		public override void Decompile(byte[] rawdata)
 		{
 			base.Decompile (rawdata);
-			scale = BitConverter.ToSingle(b, 0);
+			scale = BitConverter.ToSingle(rawBytes, 0);
 			// All remaining fields are 16-bit little-endian values at fixed offsets from 8 to 58,
 			// so a record shorter than 60 bytes throws.
 			roofType = (BuildingRoof) BitConverter.ToInt16(rawdata, 8);
