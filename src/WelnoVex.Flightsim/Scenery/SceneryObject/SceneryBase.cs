@@ -77,12 +77,11 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             SceneryObjectChangedEventArgs e = new SceneryObjectChangedEventArgs();
             e.ChangeType = changeType;
             // The handler is read at the null check and again at the call, so a handler removed
-            // between the two would throw; the copy here is of the args, not of the delegate.
-            SceneryObjectChangedEventArgs temp = e;
+            // between the two would throw.
 
             if (objectChanged != null)
             {
-                objectChanged(this, temp);
+                objectChanged(this, e);
             }
         }
 
@@ -94,11 +93,10 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             SceneryObjectErrorArgs e = new SceneryObjectErrorArgs();
             e.Message = message;
             e.Ex = ex;
-            SceneryObjectErrorArgs temp = e;
 
             if (objectError != null)
             {
-                objectError(this, temp);
+                objectError(this, e);
             }
         }
         #endregion
@@ -193,9 +191,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 
                 items.Clear();
 
-                foreach (SceneryBase thingy in orderedList)
+                foreach (SceneryBase item in orderedList)
                 {
-                    items.Add(thingy);
+                    items.Add(item);
                 }
             }
         }
@@ -211,9 +209,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 
         public virtual ObjectDraw Draw()
         {
-            ObjectDraw DrawObject = new ObjectDraw();
-
-            return DrawObject;
+            return new ObjectDraw();
         }
 
         /// <summary>
@@ -295,27 +291,27 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             foreach (KeyValuePair<string, FSBglProperty> offs in offsets)
             {
                 FSBglProperty value = offs.Value;
-                string myOffset = "      ";
+                string bitRange = "      ";
                 if (value.StartBit != -1)
                 {
-                    myOffset = value.StartBit.ToString("00 ") + value.EndBit.ToString("00 ");
+                    bitRange = value.StartBit.ToString("00 ") + value.EndBit.ToString("00 ");
                 }
 
                 StringBuilder myData = new StringBuilder("| ");
-                string[] test = BitConverter.ToString(value.RawData).Split('-');
+                string[] hexBytes = BitConverter.ToString(value.RawData).Split('-');
                 int byteperloop = 4;
                 // Prints 4 bytes per line; for example 10 bytes give lines of 4, 4 and 2, with no
                 // trailing break after the last group.
-                for (int j = 1; j <= test.Length; j++)
+                for (int j = 1; j <= hexBytes.Length; j++)
                 {
-                    myData.Append(string.Format("{0} ", test[j - 1]));
-                    if (((j % byteperloop) == 0) && (j < test.Length))
+                    myData.Append(string.Format("{0} ", hexBytes[j - 1]));
+                    if (((j % byteperloop) == 0) && (j < hexBytes.Length))
                     {
                         myData.Append(Environment.NewLine + "                                             | ");
                     }
                 }
 
-                builder.Append(string.Format("{0}{1:000   }{2}{3}{4}" + Environment.NewLine, FSFormat.Pad(value.Name, 21, " "), value.Offset, FSFormat.Pad(value.DataType.ToString(), 12, " "), myOffset, myData));
+                builder.Append(string.Format("{0}{1:000   }{2}{3}{4}" + Environment.NewLine, FSFormat.Pad(value.Name, 21, " "), value.Offset, FSFormat.Pad(value.DataType.ToString(), 12, " "), bitRange, myData));
             }
 
             return builder.ToString();
@@ -415,8 +411,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         {
             // Throws InvalidCastException when obj is not a SceneryBase.
             SceneryBase si = (SceneryBase)obj;
-            int myresult = String.Compare(name, si.Name);
-            return myresult;
+            return String.Compare(name, si.Name);
         }
 
         public virtual int CompareTo(SceneryBase obj, SceneryObjectComparer.ComparisonType compareType)
