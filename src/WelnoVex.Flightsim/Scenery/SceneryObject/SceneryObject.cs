@@ -23,7 +23,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 		public SceneryObject( string objectName, int id, byte[] rawdata, int offset, Scenery.SceneryObject.SceneryBase parent ) {
 			this.parent = parent;
 			this.offset = offset;
-			GetType( id );
+			setTypeFromId( id );
 			constructor( objectName, rawdata );
 		}
 		public SceneryObject( string objectName, byte[] rawdata, int offset, Scenery.SceneryObject.SceneryBase parent ) {
@@ -79,7 +79,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 			treeOrder += "SlantRoofBuilding,PyramidalBuilding,MultiSidedBuilding,LibraryObject,Trigger,Windsock,AttachedObject";
 		}
 
-		private void GetType( int id ) {
+		private void setTypeFromId( int id ) {
 			switch( id ) {
 				case 1:
 					type = Enumerations.SceneryObjectType.GenericBuilding;
@@ -204,9 +204,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 		}
 
 		public override ObjectDraw Draw() {
-			ObjectDraw objDraw = new ObjectDraw();
-
-			return objDraw;
+			return new ObjectDraw();
 		}
 
 		public override void Decompile( byte[] rawdata ) {
@@ -219,15 +217,15 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 			altitude.Bgl = BitConverter.ToInt32( rawdata, 12 );
 
 			Flags flag = new Flags();
-			byte altitiudeIsAgl = rawdata[16];
+			byte objectFlags = rawdata[16];
 
-			altitude.IsAGL = flag.Get( altitiudeIsAgl, 0 );
-			noAutogenSuppression = flag.Get( altitiudeIsAgl, 1 );
-			noCrash = flag.Get( altitiudeIsAgl, 2 );
-			noFog = flag.Get( altitiudeIsAgl, 3 );
-			noShadow = flag.Get( altitiudeIsAgl, 4 );
-			noZWrite = flag.Get( altitiudeIsAgl, 5 );
-			noZTest = flag.Get( altitiudeIsAgl, 6 );
+			altitude.IsAGL = flag.Get( objectFlags, 0 );
+			noAutogenSuppression = flag.Get( objectFlags, 1 );
+			noCrash = flag.Get( objectFlags, 2 );
+			noFog = flag.Get( objectFlags, 3 );
+			noShadow = flag.Get( objectFlags, 4 );
+			noZWrite = flag.Get( objectFlags, 5 );
+			noZTest = flag.Get( objectFlags, 6 );
 
 			pitch = Common.FSConvert.BglAngleToDegrees( BitConverter.ToInt16( rawdata, 18 ) );
 			bank = Common.FSConvert.BglAngleToDegrees( BitConverter.ToInt16( rawdata, 20 ) );
@@ -295,11 +293,11 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 			if( subRecordId == 4096 || subRecordId == 4098 ) {	//Attached Object Data or Attached Object data FSX
 				localPointer += 4;
 				int attachedDataId = BitConverter.ToInt16( data, localPointer );
-				int subRecordSize2 = (int)BitConverter.ToInt16( data, localPointer + 2 );
+				int attachedRecordSize = BitConverter.ToInt16( data, localPointer + 2 );
 
 				Scenery.SceneryObject.SceneryBase attachedObject = SceneryFile.ObjectFactory.New( Enumerations.SceneryObjectType.AttachedObject, "", Common.ByteArray.Empty, offset + localPointer, this );
-				attachedObject.Decompile( Common.ByteArray.Get( data, localPointer, subRecordSize2 ), (int)fsVersion );
-				attachedObject.RecordSize = subRecordSize2;
+				attachedObject.Decompile( Common.ByteArray.Get( data, localPointer, attachedRecordSize ), (int)fsVersion );
+				attachedObject.RecordSize = attachedRecordSize;
 				items.Add( attachedObject );
 			}
 		}
