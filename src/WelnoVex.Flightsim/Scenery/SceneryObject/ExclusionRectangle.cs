@@ -54,7 +54,6 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                 name = type.ToString();
             }
             compiler = FSCompiler.BGLComp;
-            // Only this record type marks itself compilable here.
             canCompile = true;
         }
 
