@@ -96,9 +96,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         private void readISFT(byte[] rawdata)
         {
             pointer = isftPointer;
-            int l = BitConverter.ToInt32(rawdata, pointer);
+            int length = BitConverter.ToInt32(rawdata, pointer);
             pointer += 4;
-            makeMDLVersion = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, pointer, l), false);
+            makeMDLVersion = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, pointer, length), false);
         }
         private void readBBOX(byte[] rawdata)
         {
@@ -128,7 +128,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             pointer += 2;
             // Anything other than 183 leaves textureList null; getTextures already allows for
             // that.
-            if((double)t != 183 )return;
+            if (t != 183) return;
             int cnt = BitConverter.ToInt16(rawdata, pointer);		// Qty of Texture File References
             textureList = new string[cnt];
             pointer += 2;
@@ -174,9 +174,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             pointer = namePointer;
             // The length read here includes a terminator, so it is reduced by one before reading
             // the name, which replaces the object name.
-            int il = BitConverter.ToInt32(rawdata, pointer) - 1;
+            int nameLength = BitConverter.ToInt32(rawdata, pointer) - 1;
             pointer += 4;
-            name = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, pointer, il), false);
+            name = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, pointer, nameLength), false);
         }
     /*------------------------------------------------------------------------------------------------*/	
         private string getTextures()
@@ -213,8 +213,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         [System.ComponentModel.Category("Dimensions")]
         public float Length
         {
-            // Length maps to xSize, Width to ySize and Height to zSize, so Width is the second
-            // value read from the box, not the third.
+            // Length maps to xSize, Width to ySize and Height to zSize, so Width is the third
+            // value read from the box, not the second.
             set { xSize = value; }
             get { return xSize; }
         }
