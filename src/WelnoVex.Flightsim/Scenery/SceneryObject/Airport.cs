@@ -279,8 +279,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             code.Attribute("state", state, true);
             code.Attribute("city", city, true);
             // Only '&' is escaped in the name before it is written as an attribute.
-            string name = airportName.Replace("&", "&amp;");
-            code.Attribute("name", name, true);
+            string escapedName = airportName.Replace("&", "&amp;");
+            code.Attribute("name", escapedName, true);
             code.Attribute("lat", this.latitude.Decimal, false);
             code.Attribute("lon", this.longitude.Decimal, false);
             code.Attribute("alt", this.altitude.Value, altitude.Format, false);
@@ -470,8 +470,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                         }
                     case AirportElementID.Com:
                         {
-                            Com coom = new Com(string.Empty, ByteArray.Get(rawdata, (localPointer - 6), this.subRecordSize), offset + localPointer - 6, this);
-                            items.Add(coom);
+                            Com com = new Com(string.Empty, ByteArray.Get(rawdata, (localPointer - 6), this.subRecordSize), offset + localPointer - 6, this);
+                            items.Add(com);
                             break;
                         }
                     case AirportElementID.Taxipoint:
@@ -512,7 +512,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                             // records. The loop increment then steps over the pair. For example,
                             // sizes 40 and 24 give 64 bytes passed to Apron and a 64-byte advance.
                             int newPointer = localPointer + this.subRecordSize - 6;
-                            if (rawdata[newPointer] != 0x30)
+                            if (rawdata[newPointer] != (int)AirportElementID.Apron2)
                                 throw new System.Exception("No second Apron record Found");
                             int size = BitConverter.ToInt32(rawdata, newPointer + 2);
                             this.subRecordSize += size;
