@@ -100,11 +100,11 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             // array are ignored.
             recordSize = BitConverter.ToInt32(rawdata, 2);
             boundaryType = (BoundaryType) rawdata[6];
-            byte x27 = rawdata[7];
+            byte altitudeTypes = rawdata[7];
             // The byte at offset 7 packs both altitude types: bits 0 to 3 give the minimum and
             // bits 4 to 7 the maximum.
-            minimumAltitudeType = (BoundaryAltitudeType) BitMath.Unpack(x27,0,3);
-            maximumAltitudeType = (BoundaryAltitudeType) BitMath.Unpack(x27,4,7);
+            minimumAltitudeType = (BoundaryAltitudeType) BitMath.Unpack(altitudeTypes,0,3);
+            maximumAltitudeType = (BoundaryAltitudeType) BitMath.Unpack(altitudeTypes,4,7);
             longitudeMinimum.Bgl = BitConverter.ToInt32(rawdata, 8);
             latitudeMinimum.Bgl = BitConverter.ToInt32(rawdata, 12);
             altitudeMinimum.Bgl = BitConverter.ToInt32(rawdata, 16);
@@ -124,17 +124,17 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
                     case 25: // Boundary name
                         // The stored length includes the 6-byte record header, which is subtracted
                         // to get the text length.
-                        int recordLength1 = BitConverter.ToInt32(rawdata, localPointer + 2) - 6;
+                        int nameLength = BitConverter.ToInt32(rawdata, localPointer + 2) - 6;
                         // A negative length or one running past the array ends parsing instead of
                         // reading out of range.
-                        if (recordLength1 < 0 || recordLength1 > rawdata.Length - localPointer - 6)
+                        if (nameLength < 0 || nameLength > rawdata.Length - localPointer - 6)
                         {
                             endOfData = true;
                             break;
                         }
-                        boundaryName = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, localPointer + 6, recordLength1), true);
-                        addOffset("name", localPointer + 6, DataType.String, ByteArray.Get(rawdata, localPointer + 6, recordLength1));
-                        localPointer += 6+recordLength1;
+                        boundaryName = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, localPointer + 6, nameLength), true);
+                        addOffset("name", localPointer + 6, DataType.String, ByteArray.Get(rawdata, localPointer + 6, nameLength));
+                        localPointer += 6+nameLength;
                         break;
                     case 33: // Boundary geometry
                         // The count of 10-byte geometry elements follows the 6-byte record header
