@@ -75,14 +75,14 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
         {
             base.Decompile (rawdata);
            
-            ushort x14 = BitConverter.ToUInt16(rawdata, 6);
+            ushort countAndType = BitConverter.ToUInt16(rawdata, 6);
             // The low bits of the word at offset 6 hold the vertex count and bits 14 to 15 hold
             // the polygon type, so a vertex count above the 14-bit field cannot be read back.
-            vertexCount = (int) BitMath.Unpack((int) x14, 0, 13);
-            uint PolType = BitMath.Unpack((int) x14, 14, 15);
+            vertexCount = (int) BitMath.Unpack((int) countAndType, 0, 13);
+            uint polygonType = BitMath.Unpack((int) countAndType, 14, 15);
             // Type 1 (bit 14 set) is a boundary; any other value decodes as a coastline, so
             // unknown codes are not kept distinct.
-            if (PolType == 1) geopolType = GeopolType.BOUNDARY;
+            if (polygonType == 1) geopolType = GeopolType.BOUNDARY;
                 else geopolType = GeopolType.COASTLINE;
             minLongitude.Bgl = BitConverter.ToInt32(rawdata, 8);
             minLatitude.Bgl = BitConverter.ToInt32(rawdata, 12);
