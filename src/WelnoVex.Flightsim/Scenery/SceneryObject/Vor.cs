@@ -219,12 +219,12 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 		[Category("Description")]
 		[Description("Vor Frequency.  Must be between 108.0 and 136.992")]
 		public double Frequency {
-			get { return (frequency / Convert.ToDouble(1000000)); }
+			get { return frequency / 1000000d; }
 			set { 
 				// The value is in MHz and is stored in hertz, for example 110.3 becomes 110300000.
 				// Values outside the range throw, and the stored frequency is left as it was.
 				if (value < 108.0 || value > 136.992) throw new Exception("Vor Frequency must be between 108.0 and 136.992");
-				frequency = value * Convert.ToDouble(1000000);
+				frequency = value * 1000000d;
 			}
 		}
 		/// <summary>
@@ -382,20 +382,20 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 				uint32 subrecord_section_size;		// Size of SubRecord, may need to round up to clear 4-byte boundary
 			*/
 			#endregion
-			int offset = 40; // start of sub record detail
+			int localPointer = 40; // start of sub record detail
 			short subrecord_section_type;
 			int subrecord_section_size;
 
 			do {
 				// Each subrecord header is 2 bytes of type plus 4 bytes of size. Fewer than 6
 				// remaining bytes ends the loop.
-				if (offset + 6 > rawdata.Length) break; // not enough data left for a subrecord header
-				subrecord_section_type = BitConverter.ToInt16(rawdata, offset);
-				offset += 2;
-				subrecord_section_size = BitConverter.ToInt32(rawdata, offset);
-				offset += 4;
+				if (localPointer + 6 > rawdata.Length) break; // not enough data left for a subrecord header
+				subrecord_section_type = BitConverter.ToInt16(rawdata, localPointer);
+				localPointer += 2;
+				subrecord_section_size = BitConverter.ToInt32(rawdata, localPointer);
+				localPointer += 4;
 				// a sized subrecord must cover its own header and lie within the record
-				bool sizeInRange = subrecord_section_size >= 6 && subrecord_section_size <= rawdata.Length - (offset - 6);
+				bool sizeInRange = subrecord_section_size >= 6 && subrecord_section_size <= rawdata.Length - (localPointer - 6);
 
 				switch (subrecord_section_type) {
 					case 20 : // 0x0014 - Localizer
@@ -415,58 +415,57 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 						addOffset("width", 52, DataType.Float);
 
 						// The localizer reads its fields directly from the current position. Its
-						// size field is not used to advance the offset.
-						offset +=2; // skip localizer id
-						heading = BitConverter.ToSingle(rawdata, offset);
-						offset += 4;
-						width = BitConverter.ToSingle(rawdata, offset);
-						offset += 4;
+						// size field is not used to advance localPointer.
+						localPointer +=2; // skip localizer id
+						heading = BitConverter.ToSingle(rawdata, localPointer);
+						localPointer += 4;
+						width = BitConverter.ToSingle(rawdata, localPointer);
+						localPointer += 4;
 						break;
 					case 21 : // 0x0015 - GlideSlope
 						// A size that is too small or runs past the record ends the loop, because
-						// offset is moved to the end.
-						if (!sizeInRange) { offset = rawdata.Length; break; }
+						// localPointer is moved to the end.
+						if (!sizeInRange) { localPointer = rawdata.Length; break; }
 						// The child receives the whole subrecord including its header. Its file
 						// offset is this record's offset plus the header's position.
-						glideSlope = new GlideSlope("Glideslope", ByteArray.Get(rawdata,offset-6,(int)subrecord_section_size), this.offset + (offset - 6), this);
+						glideSlope = new GlideSlope("Glideslope", ByteArray.Get(rawdata,localPointer-6,subrecord_section_size), this.offset + (localPointer - 6), this);
 						items.Add(glideSlope);
-						offset += (int)subrecord_section_size - 6;
+						localPointer += subrecord_section_size - 6;
 						break;
 					case 22 : // 0x0016 - DME
-						if (!sizeInRange) { offset = rawdata.Length; break; }
-						dme = new DME("DME", ByteArray.Get(rawdata,offset-6,(int)subrecord_section_size), this.offset + (offset - 6), this);
+						if (!sizeInRange) { localPointer = rawdata.Length; break; }
+						dme = new DME("DME", ByteArray.Get(rawdata,localPointer-6,subrecord_section_size), this.offset + (localPointer - 6), this);
 						items.Add(dme);
-						offset += (int)subrecord_section_size - 6;
+						localPointer += subrecord_section_size - 6;
 						break;
 					case 25 : // 0x0019 - NAME
-						if (!sizeInRange) { offset = rawdata.Length; break; }
+						if (!sizeInRange) { localPointer = rawdata.Length; break; }
 						// BitConverter.ToString returns hex pairs such as "41-42", which
 						// ConvertBitString turns back into text.
-						vorName = BitConverter.ToString(rawdata,offset,(int)subrecord_section_size-6); // 6 = size of subrecord header info
+						vorName = BitConverter.ToString(rawdata,localPointer,subrecord_section_size-6); // 6 = size of subrecord header info
 						vorName = FSConvert.ConvertBitString(vorName, true);
-						addOffset("nameId", offset - 6, DataType.Word);
-						addOffset("nameSize", offset - 4, DataType.DWord);
-						addOffset("name", offset, DataType.String, ByteArray.Get(rawdata, offset, (int) subrecord_section_size-6));
-						offset += (int)subrecord_section_size -6; // 6 only includes header info
+						addOffset("nameId", localPointer - 6, DataType.Word);
+						addOffset("nameSize", localPointer - 4, DataType.DWord);
+						addOffset("name", localPointer, DataType.String, ByteArray.Get(rawdata, localPointer, subrecord_section_size-6));
+						localPointer += subrecord_section_size -6; // 6 only includes header info
 						break;
 					case 37 : // 0x0025 - SECTION_TYPE_VOR_AIRPORTID - currently undocumented
-						if (!sizeInRange) { offset = rawdata.Length; break; }
-						offset += (int)subrecord_section_size - 6;
+						if (!sizeInRange) { localPointer = rawdata.Length; break; }
+						localPointer += subrecord_section_size - 6;
 						break;
 					case 23 : // 0x0017 - Cone Volume - not supported in this version - discard
 						goto case 37;
 					case 24 : // 0x0018 - Approach Lights - not supported in this version - discard
 						goto case 37;
 				}
-			} while (offset < rawdata.Length-1);
+			} while (localPointer < rawdata.Length-1);
 			// The display name is the ident followed by the decoded name.
 			name = ident.ID + " " + VorName;
 			if (vorType == VorType.ILS) {
 				// The last space-separated word of the name is taken as the runway. It is padded
 				// to two digits, so "9" becomes "09" and "9L" becomes "09L".
 				string rwy = WelnoVex.General.Common.NthField(vorName," ",999);
-				int length = rwy.Length;
-				switch(length) {
+				switch(rwy.Length) {
 					case 1 :
 						rwy = "0" + rwy;
 						break;
