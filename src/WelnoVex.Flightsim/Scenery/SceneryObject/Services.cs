@@ -320,7 +320,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 
             // The first four bytes of the record hold the fuel flags, so rawdata must be at least
             // four bytes long or ToUInt32 throws.
-            uint writeData = System.BitConverter.ToUInt32(rawdata,0);
+            uint fuelFlags = System.BitConverter.ToUInt32(rawdata,0);
 
             // Parse the bits into fuel entries, two bits per fuel type
             FuelAvailability[] fuel = new FuelAvailability[13];
@@ -330,7 +330,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
             {
                 // A slot whose two bits are both zero keeps the array default, so it only gets a
                 // value when the masked bits are non-zero.
-                if ((temp = (int)(writeData & mask)) != 0)
+                if ((temp = (int)(fuelFlags & mask)) != 0)
                 {
                     // The masked value is shifted back down to 0-3 before the cast; without the
                     // shift, slot 1 with value 1 would become 4.
