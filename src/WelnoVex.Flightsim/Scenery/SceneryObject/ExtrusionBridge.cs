@@ -56,13 +56,11 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
             XmlCode polylinePoint = new XmlCode(false);
 
             string code;
-            SceneryObjectType type;
             // Children are sorted into buckets by type. BankShear and other types fall to default
             // and are not written.
             foreach (SceneryBase item in items) {
-                type = item.Type;
                 code = item.Code(compileVersion, fileType);
-                switch (type) {
+                switch (item.Type) {
                     case SceneryObjectType.AltitudeSampleLocation:
                         altitudeSampleLocation.Include(code);
                         break;
@@ -128,7 +126,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
             instanceID = new Guid(ByteArray.Get(rawdata, 28, 16));
             extrusionProfile = new Guid(ByteArray.Get(rawdata, 44, 16));
             materialSet = new Guid(ByteArray.Get(rawdata, 60, 16));
-            roadWidth.Meters = (double) BitConverter.ToSingle(rawdata, 100);
+            roadWidth.Meters = BitConverter.ToSingle(rawdata, 100);
             probability = BitConverter.ToSingle(rawdata, 104);
 
             // Only the value 2 sets the flag; any other byte leaves it false.
@@ -150,7 +148,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 
             // Placement count is one byte at 109, so at most 255. Point count is a 16-bit value at
             // 110.
-            placementCount = (int) rawdata[109];
+            placementCount = rawdata[109];
             pointCount = BitConverter.ToInt16(rawdata, 110);
 
             // Placements of 16 bytes come first, then points of 12 bytes; with 2 placements the
