@@ -74,31 +74,31 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject
 			// All remaining fields are 16-bit little-endian values at fixed offsets from 8 to 58,
 			// so a record shorter than 60 bytes throws.
 			roofType = (BuildingRoof) BitConverter.ToInt16(rawdata, 8);
-			sizeX.Meters = (int) BitConverter.ToInt16(rawdata, 10);
-			sizeZ.Meters = (int) BitConverter.ToInt16(rawdata, 12);
-			bottomTexture= (int) BitConverter.ToInt16(rawdata, 14);
-			sizeBottomY.Meters= (int) BitConverter.ToInt16(rawdata, 16);
-			textureIndexBottomX = (int) BitConverter.ToInt16(rawdata, 18);
-			textureIndexBottomZ = (int) BitConverter.ToInt16(rawdata, 20);
-			windowTexture = (int) BitConverter.ToInt16(rawdata, 22);
-			sizeWindowY.Meters = (int) BitConverter.ToInt16(rawdata, 24); 
-			textureIndexWindowX = (int) BitConverter.ToInt16(rawdata, 26); 
-			textureIndexWindowY = (int) BitConverter.ToInt16(rawdata, 28); 
-			textureIndexWindowZ = (int) BitConverter.ToInt16(rawdata, 30); 
-			topTexture = (int) BitConverter.ToInt16(rawdata, 32);
-			sizeTopY.Meters = (int) BitConverter.ToInt16(rawdata, 34);
-			textureIndexTopX = (int) BitConverter.ToInt16(rawdata, 36);
-			textureIndexTopZ = (int) BitConverter.ToInt16(rawdata, 38);
-			roofTexture = (int) BitConverter.ToInt16(rawdata, 40);	
-			textureIndexRoofX = (int) BitConverter.ToInt16(rawdata, 42);
-			textureIndexRoofZ = (int) BitConverter.ToInt16(rawdata, 44);
-			sizeRoofY.Meters = (int) BitConverter.ToInt16(rawdata, 46);
-			textureIndexGableY = (int) BitConverter.ToInt16(rawdata, 48);	
-			gableTexture = (int) BitConverter.ToInt16(rawdata, 50);	
-			textureIndexGableZ = (int) BitConverter.ToInt16(rawdata, 52);	
-			faceTexture = (int) BitConverter.ToInt16(rawdata, 54);	
-			textureIndexFaceX = (int) BitConverter.ToInt16(rawdata, 56);
-			textureIndexFaceY = (int) BitConverter.ToInt16(rawdata, 58);
+			sizeX.Meters = BitConverter.ToInt16(rawdata, 10);
+			sizeZ.Meters = BitConverter.ToInt16(rawdata, 12);
+			bottomTexture= BitConverter.ToInt16(rawdata, 14);
+			sizeBottomY.Meters= BitConverter.ToInt16(rawdata, 16);
+			textureIndexBottomX = BitConverter.ToInt16(rawdata, 18);
+			textureIndexBottomZ = BitConverter.ToInt16(rawdata, 20);
+			windowTexture = BitConverter.ToInt16(rawdata, 22);
+			sizeWindowY.Meters = BitConverter.ToInt16(rawdata, 24); 
+			textureIndexWindowX = BitConverter.ToInt16(rawdata, 26); 
+			textureIndexWindowY = BitConverter.ToInt16(rawdata, 28); 
+			textureIndexWindowZ = BitConverter.ToInt16(rawdata, 30); 
+			topTexture = BitConverter.ToInt16(rawdata, 32);
+			sizeTopY.Meters = BitConverter.ToInt16(rawdata, 34);
+			textureIndexTopX = BitConverter.ToInt16(rawdata, 36);
+			textureIndexTopZ = BitConverter.ToInt16(rawdata, 38);
+			roofTexture = BitConverter.ToInt16(rawdata, 40);	
+			textureIndexRoofX = BitConverter.ToInt16(rawdata, 42);
+			textureIndexRoofZ = BitConverter.ToInt16(rawdata, 44);
+			sizeRoofY.Meters = BitConverter.ToInt16(rawdata, 46);
+			textureIndexGableY = BitConverter.ToInt16(rawdata, 48);	
+			gableTexture = BitConverter.ToInt16(rawdata, 50);	
+			textureIndexGableZ = BitConverter.ToInt16(rawdata, 52);	
+			faceTexture = BitConverter.ToInt16(rawdata, 54);	
+			textureIndexFaceX = BitConverter.ToInt16(rawdata, 56);
+			textureIndexFaceY = BitConverter.ToInt16(rawdata, 58);
 		}
 		#endregion
 
