@@ -66,7 +66,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject {
 		public override void Decompile(byte[] rawdata) {
 			base.Decompile( rawdata );
 
-			heading = (double)BitConverter.ToUInt16(rawdata, 5) * (360D)/ 65280;
+			heading = BitConverter.ToUInt16(rawdata, 5) * 360D / 65280;
 			markerType = (Enumerations.MarkerType)rawdata[7];
 			longitude.Bgl = BitConverter.ToInt32( rawdata, 8 );
 			latitude.Bgl = BitConverter.ToInt32( rawdata, 12 );
