@@ -48,16 +48,16 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 		public override void Decompile(byte[] rawdata)
 		{
 			base.Decompile(rawdata);
-			int offset=0;
-			int entrySize = BitConverter.ToInt16(rawdata,6);
+			int index=0;
+			int entryCount = BitConverter.ToInt16(rawdata,6);
 			int pos = 8;
-			int entrySizeActual=8;
-			for(int i=0;i<entrySize;i++)
+			int entrySize=8;
+			for(int i=0;i<entryCount;i++)
 			{
-				TaxiwayName t = new TaxiwayName(String.Empty,offset,ByteArray.Get(rawdata,pos,entrySizeActual),this.offset + pos,this);
+				TaxiwayName t = new TaxiwayName(String.Empty,index,ByteArray.Get(rawdata,pos,entrySize),this.offset + pos,this);
 				items.Add(t);
-				pos+=entrySizeActual;
-				offset++;
+				pos+=entrySize;
+				index++;
 			}
 		}
 		#endregion

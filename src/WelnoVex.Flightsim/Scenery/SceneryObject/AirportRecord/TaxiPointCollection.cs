@@ -54,15 +54,15 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 		{
 			base.Decompile(rawdata);
 			FSBoundingBox bb = new FSBoundingBox();
-			int offset=0;
-			int entrySize = BitConverter.ToInt16(rawdata,6);
+			int index=0;
+			int entryCount = BitConverter.ToInt16(rawdata,6);
 			int pos = 8;
-			int entrySizeActual=12;
-			for(int i=0;i<entrySize;i++)
+			int entrySize=12;
+			for(int i=0;i<entryCount;i++)
 			{
 				// The first index is the point's ordinal in the list. The absolute file position
 				// passed on is this.offset plus pos.
-				TaxiwayPoint t = new TaxiwayPoint(String.Empty,offset,ByteArray.Get(rawdata,pos,entrySizeActual),this.offset + pos,this);
+				TaxiwayPoint t = new TaxiwayPoint(String.Empty,index,ByteArray.Get(rawdata,pos,entrySize),this.offset + pos,this);
 				// The first point seeds the box, so the min/max comparisons start from real
 				// coordinates rather than from zero.
 				if(i==0)
@@ -80,8 +80,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 					if(t.DecimalLon > bb.LonMax){bb.LonMax = t.DecimalLon;}
 				}
 				items.Add(t);
-				pos+=entrySizeActual;
-				offset++;
+				pos+=entrySize;
+				index++;
 			}
 			// This replaces the parent's bounding box. With a count of zero, the parent gets a box
 			// that was never filled.
