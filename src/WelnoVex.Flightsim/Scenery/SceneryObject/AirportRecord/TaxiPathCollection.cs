@@ -75,19 +75,19 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 
             // Each path takes 20 bytes after an 8-byte header, so for 3 paths the record must be
             // at least 8 + 3 * 20 = 68 bytes long.
-            int recordSize = 20;
-            int offset = 8;
+            int pathSize = 20;
+            int pos = 8;
 
             // The path count is a signed 16-bit value at byte 6; zero or a negative count adds no
             // items.
-            int childrenFound = System.BitConverter.ToInt16(rawdata, 6);
+            int pathCount = System.BitConverter.ToInt16(rawdata, 6);
 
-            for (int i = 0; i < childrenFound; i++)
+            for (int i = 0; i < pathCount; i++)
             {
                 TaxiwayPath tw = new TaxiwayPath("Taxiway Path",
-                                        ByteArray.Get(rawdata, offset, recordSize),
-                                        this.offset + offset, this);
-                offset += recordSize;
+                                        ByteArray.Get(rawdata, pos, pathSize),
+                                        this.offset + pos, this);
+                pos += pathSize;
                 items.Add(tw);
             }
         }
