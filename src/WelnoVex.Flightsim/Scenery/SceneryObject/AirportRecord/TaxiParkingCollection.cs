@@ -63,28 +63,28 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
             this.bglID = BitConverter.ToInt16(rawdata, 0);
             int fixedBytes = 20;
 
-            // Records with id 61 use a 36-byte fixed part per parking instead of 20.
-            if (this.bglID == 61)
+            // ParkingX records (id 61) use a 36-byte fixed part per parking instead of 20.
+            if ((AirportElementID)this.bglID == AirportElementID.ParkingX)
                 fixedBytes = 36;
 
             int itemCount = 0;
             // Item count sits at byte 6 and entries start at byte 8 of the record.
             int numItems = BitConverter.ToInt16(rawdata, 6);
 
-            int offset = 8;
+            int pos = 8;
 
             for (int i = 0; i < numItems; i++)
             {
-                int def = BitConverter.ToInt32(rawdata, offset);
+                int def = BitConverter.ToInt32(rawdata, pos);
                 // Bits 24 to 31 of the first dword give the number of extra 4-byte entries, for
                 // example 3 gives 20 + 12 = 32 bytes.
                 int entryBytes = fixedBytes + (int)BitMath.Unpack(def, 24, 31) * 4;
 
                 // Taxi Parking
-                TaxiwayParking taxiParking = new TaxiwayParking(String.Empty, itemCount, ByteArray.Get(rawdata, offset, entryBytes), this.offset + offset, this);
+                TaxiwayParking taxiParking = new TaxiwayParking(String.Empty, itemCount, ByteArray.Get(rawdata, pos, entryBytes), this.offset + pos, this);
                 // Offsets advance by each entry's own size, so one wrong size misaligns every
                 // later parking.
-                offset += entryBytes;
+                pos += entryBytes;
                 this.items.Add(taxiParking);
                 itemCount++;
             }
