@@ -80,33 +80,33 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			}
             // Signs start right after the count: 28+4=32 for id 5, 44+4=48 otherwise.
             int row = bglID == 5 ? 32 : 48;
-			int end = Math.Min((int) recordSize, rawdata.Length);
+			int end = Math.Min(recordSize, rawdata.Length);
 			// Each entry is 12 fixed bytes and then a zero-terminated label; the loop needs at
 			// least the fixed part inside the buffer.
 			while (row < end - 1 && row + 12 < rawdata.Length)
 			{
                 int pointer = row + 12;
-                int expire = 0;
+                int labelLength = 0;
                 // Counts label bytes up to the terminating zero or the end of the buffer.
-                while (pointer + expire < rawdata.Length && rawdata[pointer + expire] != 0)
-					expire++;
+                while (pointer + labelLength < rawdata.Length && rawdata[pointer + labelLength] != 0)
+					labelLength++;
 				// An odd label length gets one pad byte and an even one gets two, so the entry
 				// length stays even; a 3-byte label gives 12+3+1=16.
-				int padding = (expire % 2 != 0) ? 1 : 2;
+				int padding = (labelLength % 2 != 0) ? 1 : 2;
 				// A label whose padding would run past the buffer ends the walk without adding a
 				// partial sign.
-				if (pointer + expire + padding > rawdata.Length)
+				if (pointer + labelLength + padding > rawdata.Length)
 					break;
-				string label = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, pointer, expire  ), false);
+				string label = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, pointer, labelLength  ), false);
 				TaxiwaySign sign = new TaxiwaySign("", WelnoVex.Flightsim.Common.ByteArray.Empty, this.offset + row, this);
 				// Each sign takes the collection's reference latitude and longitude.
 				sign.signDecompile(ByteArray.Get(rawdata, row, 12), latitude, longitude, label);
-                sign.RecordSize = 12 + expire;
-                if (expire % 2 != 0) sign.RecordSize += 1; else sign.RecordSize += 2;
+                sign.RecordSize = 12 + labelLength;
+                if (labelLength % 2 != 0) sign.RecordSize += 1; else sign.RecordSize += 2;
 				sign.Complexity = complexity;
 				sign.RawData = ByteArray.Get(rawdata, row, sign.RecordSize);
-				row = pointer + expire;
-                if (expire % 2 != 0) row++; else row += 2;
+				row = pointer + labelLength;
+                if (labelLength % 2 != 0) row++; else row += 2;
                 items.Add(sign);
             }
 		}
