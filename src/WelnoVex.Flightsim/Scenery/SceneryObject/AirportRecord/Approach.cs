@@ -95,7 +95,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			// Children are collected into separate buffers so that each kind is written as one
 			// group, whatever order the items are in.
 			XmlCode legs = new XmlCode (false);
-			XmlCode depLegs = new XmlCode (false);
+			XmlCode missedLegs = new XmlCode (false);
 			XmlCode transitions = new XmlCode (false);
 
 			code.OpenElement ("Approach");
@@ -104,7 +104,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			code.Attribute ("type", this.approachType.ToString (), false);
 
 			// numbered runways drop the leading character of the enumeration name
-			if ((int) this.runwayNumber < 37)
+			if (this.runwayNumber < RunwayNumber.NORTH)
 				code.Attribute ("runway", this.runwayNumber.ToString ().Substring (1), false);
 			else
 				code.Attribute ("runway", this.runwayNumber.ToString (), false);
@@ -119,21 +119,21 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			code.Attribute ("heading", this.Heading, false);
 			code.CloseAttribute ("missedAltitude", this.missedAltitude.Value, this.missedAltitude.Format);
 
-			SceneryObjectType type;
-			string data;
+			SceneryObjectType childType;
+			string childCode;
 
 			foreach (SceneryBase child in this.items)
 			{
-				type = child.Type;
-				data = child.Code (compileVersion, fileType);
-				if (type == SceneryObjectType.ApproachLeg)
-					legs.Include (data);
+				childType = child.Type;
+				childCode = child.Code (compileVersion, fileType);
+				if (childType == SceneryObjectType.ApproachLeg)
+					legs.Include (childCode);
 
-				if (type == SceneryObjectType.MissedApproachLeg)
-					depLegs.Include (data);
+				if (childType == SceneryObjectType.MissedApproachLeg)
+					missedLegs.Include (childCode);
 
-				if (type == SceneryObjectType.Transition)
-					transitions.Include (data);
+				if (childType == SceneryObjectType.Transition)
+					transitions.Include (childCode);
 			}
 
 			// A wrapper element is written only when at least one leg of that kind exists, so an
@@ -145,10 +145,10 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 				code.CloseElement ("ApproachLegs");
 			}
 
-			if (depLegs.Output.Length > 0)
+			if (missedLegs.Output.Length > 0)
 			{
 				code.Include ("<MissedApproachLegs>");
-				code.Include (depLegs.Output);
+				code.Include (missedLegs.Output);
 				code.CloseElement ("MissedApproachLegs");
 			}
 
@@ -207,16 +207,15 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			temp = BitConverter.ToInt32 (rawdata, 12);
 
 			// first 5 bits are the type
-			uint fixvalue = BitMath.Unpack (temp, 0, 4);
-			this.fixType = (FixType) fixvalue;
+			this.fixType = (FixType) BitMath.Unpack (temp, 0, 4);
 
 			// last 27 bits are the ident
 			this.fixIdent.Bgl = BitMath.Unpack (temp, 5, 31);
 
 			// The int32 at byte 16 packs the region in bits 0-10 and the airport ident in bits
 			// 11-31.
-			this.fixRegion.Bgl = (int) BitMath.Unpack ((uint) BitConverter.ToInt32 (rawdata, 16), 0, 10);
-			this.airportICAO.Bgl = BitMath.Unpack ((uint) BitConverter.ToInt32 (rawdata, 16), 11, 31);
+			this.fixRegion.Bgl = (int) BitMath.Unpack (BitConverter.ToInt32 (rawdata, 16), 0, 10);
+			this.airportICAO.Bgl = BitMath.Unpack (BitConverter.ToInt32 (rawdata, 16), 11, 31);
 
 			this.altitude.Meters = BitConverter.ToSingle (rawdata, 20);
 			this.heading = BitConverter.ToSingle (rawdata, 24);
@@ -228,12 +227,12 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			int localEnd = this.recordSize;
 			while (localPointer < localEnd)
 			{
-				int recordnum = BitConverter.ToInt16 (rawdata, localPointer);
+				int subRecordId = BitConverter.ToInt16 (rawdata, localPointer);
 				int subRecordSize = BitConverter.ToInt32 (rawdata, localPointer + 2);
 				localPointer += 6;
 				// An unrecognised id is skipped by its size; a size below 6 leaves the position just
 				// past the header.
-				switch (recordnum)
+				switch (subRecordId)
 				{
 					case 0x2D:
 						localPointer = analyzeApproachLegs (rawdata, localPointer);
