@@ -218,8 +218,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 				index+=4;
 				// A size below 6 would stop the index from advancing, so parsing stops instead.
 				if (subRecordSize<6) break;
-				// A size running past the data ends parsing; setting index to the last header
-				// position records how far the scan reached.
+				// A size running past the data ends parsing.
 				if (subRecordSize>rawdata.Length-index+6) {index=rawdata.Length-6; break;}
 				// The slice starts 6 bytes back so each sub-record gets its own header; its file
 				// offset is offset+index-6. For example, the first sub-record with offset 1000
