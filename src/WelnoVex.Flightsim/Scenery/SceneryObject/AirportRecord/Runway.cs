@@ -112,7 +112,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			text.Attribute("width",runwayWidth.Value,runwayWidth.Format,false);
 			// Numbers below 37 have their enum name written without its first character; larger
 			// values are written whole. This rule matches generateRunwayID.
-			if ((int)primaryRunwayNumber<37)
+			if (primaryRunwayNumber<RunwayNumber.NORTH)
 				text.Attribute("number",primaryRunwayNumber.ToString().Substring(1),false);
 			else
 				text.Attribute("number",primaryRunwayNumber.ToString(),false);
@@ -263,7 +263,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 		/// </summary>
 		private void generateRunwayID()
 		{
-			if ( (int)primaryRunwayNumber < 37)
+			if ( primaryRunwayNumber < RunwayNumber.NORTH)
 				primaryRunwayID = primaryRunwayNumber.ToString().Substring( 1 );
 			else
 				primaryRunwayID = primaryRunwayNumber.ToString();
@@ -271,7 +271,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			if (primaryRunwayDesignator!=RunwayDesignator.NONE)
 				primaryRunwayID+=primaryRunwayDesignator.ToString().Substring(0,1);
 
-			if ( (int)secondaryRunwayNumber < 37)
+			if ( secondaryRunwayNumber < RunwayNumber.NORTH)
 				secondaryRunwayID = secondaryRunwayNumber.ToString().Substring( 1 );
 			else
 				secondaryRunwayID = secondaryRunwayNumber.ToString();

@@ -48,7 +48,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord {
 			xmlCode.Attribute("heading", heading, false);
             // Enum values below 37 have their first character of the name dropped for the number
             // attribute; higher values are written unchanged.
-            if ((int) runwayNumber < 37) {
+            if (runwayNumber < RunwayNumber.NORTH) {
     			xmlCode.Attribute("number", runwayNumber.ToString().Substring(1), false);
             }
             else {

@@ -75,7 +75,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 			if (pathType == PathType.RUNWAY)
 			{
 				// numbered runways drop the leading character of the enumeration name
-				if ((int)runwayNumber < 37)
+				if (runwayNumber < RunwayNumber.NORTH)
 					code.Attribute("number", runwayNumber.ToString().Substring(1), false);
 				else
 					code.Attribute("number", runwayNumber.ToString(), false);
