@@ -81,10 +81,10 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
             int dat = BitConverter.ToInt32(rawdata, 0);
             // Word 0 layout: name in bits 0 to 5, pushback in 6 to 7, type in 8 to 11, number in
             // 12 to 23, airline code count in 24 to 31.
-            int parkType = (int)BitMath.Unpack(dat,  0,  5);
+            int parkingNameValue = (int)BitMath.Unpack(dat,  0,  5);
             // Adds 64 in case the unpacked six-bit field comes back negative.
-            if(parkType<0) parkType += 64;
-                parkingName = (ParkingName)parkType;
+            if(parkingNameValue<0) parkingNameValue += 64;
+                parkingName = (ParkingName)parkingNameValue;
             pushback = (ParkingPushback)BitMath.Unpack(dat,  6,  7);
             parkingType = (ParkingType)BitMath.Unpack(dat,  8, 11);
             number = (int)BitMath.Unpack(dat, 12, 23);
@@ -93,8 +93,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
             name = parkingType.ToString() + number.ToString(" ####"); // So we can see what the parking spots are called within the Parking Tree
             airlineCodeCount = (int)BitMath.Unpack(dat, 24, 31);
 
-            radius.Meters = (double)BitConverter.ToSingle(rawdata, 4);
-            heading = (double)BitConverter.ToSingle(rawdata, 8);
+            radius.Meters = BitConverter.ToSingle(rawdata, 4);
+            heading = BitConverter.ToSingle(rawdata, 8);
 
         // FS9 or FSX check
             fsVersion = "FS9";
@@ -132,13 +132,11 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
                 addOffset("airlineCodes", longStart, DataType.String, ByteArray.Get(rawdata, longStart, airlineCodeCount * 4));
 
                 // Data Section 2 (Airline codes imported are 4 letters)
-                string airCode = String.Empty;
                 // Each code takes 4 bytes and is joined with ", "; the last separator is removed
                 // afterwards.
                 for (int i=0; i<airlineCodeCount; i++)
                 {
-                    airCode = FSConvert.ConvertBitString(BitConverter.ToString(rawdata, longStart, 4), true);
-                    airlineCodes += airCode + ", ";
+                    airlineCodes += FSConvert.ConvertBitString(BitConverter.ToString(rawdata, longStart, 4), true) + ", ";
                     longStart += 4;
                 }
                 airlineCodes = airlineCodes.Substring(0, airlineCodes.Length - 2);
