@@ -162,9 +162,8 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 		{
 			get
 			{
-				double result;
 				// Only the magnitude is returned, so 45.5 south and 45.5 north both give 45.5.
-				return result = Math.Abs(this.latitude.Decimal);
+				return Math.Abs(this.latitude.Decimal);
 			}
 		}
 
@@ -174,8 +173,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
 		{
 			get
 			{
-				double result;
-				return result = Math.Abs(this.longitude.Decimal);
+				return Math.Abs(this.longitude.Decimal);
 			}
 		}
 
