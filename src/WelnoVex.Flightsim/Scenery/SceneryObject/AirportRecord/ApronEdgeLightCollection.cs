@@ -79,7 +79,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
             int from = 0;
             int to = 0;
             ArrayList edge = new ArrayList();
-            int lineStart = 1;
+            int chainEnd = 1;
 
             // The first chain is seeded with vertices 0 and 1, so the record needs at least two
             // vertices, and the first edge in the table is not read.
@@ -96,14 +96,14 @@ namespace WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord
                 to = BitConverter.ToInt16(rawdata, EdgeStart + 6);
                 // An edge that starts where the last one ended extends the current chain. Any
                 // other edge closes the chain and starts a new one from its own two ends.
-                if (from == lineStart) {
-                    lineStart = to;
+                if (from == chainEnd) {
+                    chainEnd = to;
                     edge.Add(vertices[to]);
                 } else {
     				EdgeLights edgeLights = new EdgeLights("", ByteArray.Empty, 0, this);
                     edgeLights.AddVertexList(edge);
 	    			items.Add(edgeLights);
-                    lineStart = to;
+                    chainEnd = to;
                     edge.Clear();
                     edge.Add(vertices[from]);
                     edge.Add(vertices[to]);
