@@ -1,5 +1,6 @@
 using System;
 using WelnoVex.Flightsim.Common;
+using WelnoVex.Flightsim.Enumerations;
 
 namespace WelnoVex.Flightsim.Types
 {
@@ -9,8 +10,8 @@ namespace WelnoVex.Flightsim.Types
 		{
 			get
 			{
-				// A unit setting of 0 means meters; every other value gives feet.
-				if(DefinedUnits.Altitude == 0)
+				// The Meters setting gives meters; every other value gives feet.
+				if(DefinedUnits.Altitude == AltitudeUnits.Meters)
 					return "#####0.0##M";
 				else
 					return "#####0.0##F";
@@ -20,14 +21,14 @@ namespace WelnoVex.Flightsim.Types
 		{
 			get
 			{
-				if(DefinedUnits.Altitude == 0)
+				if(DefinedUnits.Altitude == AltitudeUnits.Meters)
 					return Meters;
 				else
 					return Feet;
 			}
 			set
 			{
-				if(DefinedUnits.Altitude == 0)
+				if(DefinedUnits.Altitude == AltitudeUnits.Meters)
 					Meters = value;
 				else
 					Feet = value;
@@ -52,7 +53,7 @@ namespace WelnoVex.Flightsim.Types
 		{
 			// BGL altitude is whole millimeters, truncated toward zero: 12.3456 m becomes 12345.
 			get{return (int)(altitude * 1000);}
-			set{altitude = Math.Round((value / 1000.0), 3, MidpointRounding.ToEven);}
+			set{altitude = Math.Round(value / 1000.0, 3, MidpointRounding.ToEven);}
 		}
 		public string Xml
 		{
