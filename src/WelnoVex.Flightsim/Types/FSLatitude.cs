@@ -60,8 +60,7 @@ namespace WelnoVex.Flightsim.Types
                         sign = -1;
                         break;
                     default:
-                        Exception xc = new Exception("Invalid Format.  Ordinal must be N or S");
-                        throw xc;
+                        throw new Exception("Invalid Format.  Ordinal must be N or S");
                 }
                 double deg;
                 double min;
@@ -75,8 +74,7 @@ namespace WelnoVex.Flightsim.Types
                 }
                 else
                 {
-                    Exception xce = new Exception("Format is wrong no space found");
-                    throw xce;
+                    throw new Exception("Format is wrong no space found");
                 }
             }
         }
@@ -120,7 +118,7 @@ namespace WelnoVex.Flightsim.Types
         }
         public long FSUIPC
         {
-            get { return (long)((double)this.latitude / 90.0 * 4.2957189152768E+16); }
+            get { return (long)(this.latitude / 90.0 * 4.2957189152768E+16); }
             set { this.latitude = (double)value * 90.0 / 4.2957189152768E+16; }
         }
         public int FSUIPCOffset
