@@ -54,7 +54,7 @@ namespace WelnoVex.Flightsim.Types {
 				return result.ToString();
 			}
 			set {
-				// format "NN MM.MMMMMM"
+				// format "EDDD MM.MMMMMM" (or W), as the getter writes it
 				int sign;
 				double degrees, minutes;
 
@@ -118,7 +118,7 @@ namespace WelnoVex.Flightsim.Types {
 			}
 		}
 		/// <summary>
-		/// Gets or sets the FSUIPC format for latitude or longitude
+		/// Gets or sets the FSUIPC format for longitude
 		/// </summary>
 		public long FSUIPC {
 			get {
@@ -134,7 +134,7 @@ namespace WelnoVex.Flightsim.Types {
 			get { return this.fsuipcOffset; }
 		}
 		/// <summary>
-		/// Gets and sets the latitude using the default method
+		/// Gets and sets the longitude using the default method
 		/// </summary>
 		public string Value {
 			get {
