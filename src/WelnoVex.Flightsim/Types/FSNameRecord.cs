@@ -122,17 +122,17 @@ namespace WelnoVex.Flightsim.Types
 		{
 			get
 			{
-				string state;
+				string stateOrCountry;
 				// Only an empty string falls back to the country. A null state leaves an empty
 				// segment.
 				if(this.state == string.Empty)
-					state = this.country;
+					stateOrCountry = this.country;
 				else
-					state = this.state;
+					stateOrCountry = this.state;
 				// The sort key is country, state, city, ident, then airport. With no state the
 				// country is repeated, as in "France¬France¬Paris¬".
 				return this.country
-				+ @"¬" + state 
+				+ @"¬" + stateOrCountry 
 				+ @"¬" + this.city
 				+ @"¬" + this.icao.ID
 				+ " - " + this.airport;

@@ -55,18 +55,18 @@ namespace WelnoVex.Flightsim.Types
 
         private int encode(string ident)
         {
-            int idx;
+            int result;
             int pos;
             int c;
 
             if (ident.Length == 0)
                 return 0;
 
-            idx = 0;
+            result = 0;
 
             for (pos = 0; pos < ident.Length; pos++)
             {
-                c = (int)ident[pos];
+                c = ident[pos];
 
                 if (c < 58)
                     c -= 46;
@@ -75,12 +75,12 @@ namespace WelnoVex.Flightsim.Types
 
                 // Multiplies after each add, so one extra factor of 38 is divided out below. For
                 // example "A1" gives (12*38+3) = 459.
-                idx = (idx + c) * 38;
+                result = (result + c) * 38;
             }
 
-            idx /= 38;
+            result /= 38;
 
-            return idx;
+            return result;
         }
 
     }
