@@ -6,6 +6,7 @@ using WelnoVex.Flightsim.Types;
 using WelnoVex.Flightsim.Enumerations;
 using WelnoVex.Flightsim.Scenery.SceneryFile;
 using WelnoVex.Flightsim.Scenery.SceneryObject;
+using WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord;
 
 using WelnoVex.General;
 
@@ -15,7 +16,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement {
 	/// </summary>
 	public class ApproachLight : SceneryObject.SceneryBase {
 
-        private int iD;
+        private int elementId;
 		private ApproachLightType lightType;
 		private bool endlights;
 		private bool reil;
@@ -62,9 +63,10 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement {
 		public override void Decompile(byte[] rawdata)
 		{
 			base.Decompile(rawdata);
-            iD = BitConverter.ToInt16(rawdata, 0);
-            // An ID of 15 marks the primary end; every other value is treated as secondary.
-            if (iD == 15) {
+            elementId = BitConverter.ToInt16(rawdata, 0);
+            // The PrimaryApproachLights ID (15) marks the primary end; every other value is treated
+            // as secondary.
+            if ((RunwayElementID)elementId == RunwayElementID.PrimaryApproachLights) {
     			name = "Primary Approach Lights";
                 runwayEnd = RunwayEnd.PRIMARY;
             }
@@ -72,15 +74,14 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement {
     			name = "Secondary Approach Lights";
                 runwayEnd = RunwayEnd.SECONDARY;
             }
-			int spacing = BitConverter.ToInt32(rawdata, 2);
 
-            byte tmp = rawdata[6];
+            byte systemFlags = rawdata[6];
 			// Byte 6 holds the system type in its low bits; bits 5, 6 and 7 are the end light,
 			// REIL and touchdown flags.
-			lightType = (ApproachLightType) BitMath.Unpack(tmp, 0, 4);
-			endlights = flags.Get(tmp, 5);
-			reil = flags.Get(tmp, 6);
-			touchdown = flags.Get(tmp, 7);
+			lightType = (ApproachLightType) BitMath.Unpack(systemFlags, 0, 4);
+			endlights = flags.Get(systemFlags, 5);
+			reil = flags.Get(systemFlags, 6);
+			touchdown = flags.Get(systemFlags, 7);
             // The strobe count is a single byte, so 0 to 255.
             strobeCount = rawdata[7];
 

@@ -2,6 +2,7 @@ using System;
 using WelnoVex.Flightsim.Common;
 using WelnoVex.Flightsim.Enumerations;
 using WelnoVex.Flightsim.Scenery.SceneryObject;
+using WelnoVex.Flightsim.Scenery.SceneryObject.AirportRecord;
 using WelnoVex.Flightsim.Types;
 
 namespace WelnoVex.Flightsim.Scenery.SceneryElement
@@ -56,13 +57,13 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			// attributes are written.
 			switch (extensionType)
 			{
-				case (RunwayExtensionType.OFFSET_THRESHOLD):
+				case RunwayExtensionType.OFFSET_THRESHOLD:
 					DataCode.OpenElement("OffsetThreshold");
 					break;
-				case (RunwayExtensionType.OVERRUN):
+				case RunwayExtensionType.OVERRUN:
 					DataCode.OpenElement("Overrun");
 					break;
-				case (RunwayExtensionType.BLASTPAD):
+				case RunwayExtensionType.BLASTPAD:
 					DataCode.OpenElement("BlastPad");
 					break;
 			}
@@ -98,29 +99,29 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 		{
             // IDs come in pairs by kind, primary end first: 5 and 6 for offset threshold, 7 and 8
             // for blast pad, 9 and 10 for overrun.
-            switch (extensionID) 
+            switch ((RunwayElementID)extensionID) 
             {
-                case 5:
+                case RunwayElementID.PrimaryOffsetThreshold:
                     extensionType = RunwayExtensionType.OFFSET_THRESHOLD;
                     end = RunwayEnd.PRIMARY;
                     break;
-                case 6:
+                case RunwayElementID.SecondaryOffsetThreshold:
                     extensionType = RunwayExtensionType.OFFSET_THRESHOLD;
                     end = RunwayEnd.SECONDARY;
                     break;
-                case 7:
+                case RunwayElementID.PrimaryBlastpad:
                     extensionType = RunwayExtensionType.BLASTPAD;
                     end = RunwayEnd.PRIMARY;
                     break;
-                case 8:
+                case RunwayElementID.SecondaryBlastpad:
                     extensionType = RunwayExtensionType.BLASTPAD;
                     end = RunwayEnd.SECONDARY;
                     break;
-                case 9:
+                case RunwayElementID.PrimaryOverrun:
 				    extensionType = RunwayExtensionType.OVERRUN;
                     end = RunwayEnd.PRIMARY;
                     break;
-                case 10:
+                case RunwayElementID.SecondaryOverrun:
                     extensionType = RunwayExtensionType.OVERRUN;
                     end = RunwayEnd.SECONDARY;
                     break;
