@@ -47,16 +47,16 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 		#endregion
 
 		#region Constructors
-		public Leg(string objectName, SceneryObjectType legType, byte[] rawdata, int offset, SceneryBase parent)
+		public Leg(string objectName, SceneryObjectType objectType, byte[] rawdata, int offset, SceneryBase parent)
 		{
 			this.parent = parent;
 			this.offset = offset;
-			constructor(objectName, legType);
+			constructor(objectName, objectType);
 			if(rawdata.Length > 1){Decompile(rawdata);}
 		}
-		private void constructor(string objectName, SceneryObjectType legType)
+		private void constructor(string objectName, SceneryObjectType objectType)
 		{
-			type = legType;
+			type = objectType;
 			Constructor(objectName);
 			compiler = FSCompiler.BGLComp;
 		}
@@ -106,20 +106,20 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			altitudeDescriptor = rawdata[1];
 			// Flags word: turn direction in bits 0 and 1, true course in bit 8, time in bit 9 and
 			// fly over in bit 10.
-			int flags = BitConverter.ToUInt16(rawdata,2);
+			int flagWord = BitConverter.ToUInt16(rawdata,2);
 			Flags flag = new Flags();
-			turnDirection = (int)BitMath.Unpack(flags,0,1);
-			trueCourse = flag.Get(flags,8);
-			isTime = flag.Get(flags,9);
-			flyOver = flag.Get(flags,10);
+			turnDirection = (int)BitMath.Unpack(flagWord,0,1);
+			trueCourse = flag.Get(flagWord,8);
+			isTime = flag.Get(flagWord,9);
+			flyOver = flag.Get(flagWord,10);
 			// Fix and recommended fix: type in bits 0 to 4 and ident in bits 5 to 31, then the
 			// region in bits 0 to 10 of the next DWORD.
 			uint t = BitConverter.ToUInt32(rawdata,4);
-			fixType = (FixType)(int)BitMath.Unpack(t,0,4);
+			fixType = (FixType)BitMath.Unpack(t,0,4);
 			fixIdent.Bgl = BitMath.Unpack(t,5,31);
 			fixRegion.Bgl = (int)BitMath.Unpack(BitConverter.ToUInt32(rawdata,8),0,10);
 			t = BitConverter.ToUInt32(rawdata,12);
-			recommendedType = (FixType)(int)BitMath.Unpack(t,0,4);
+			recommendedType = (FixType)BitMath.Unpack(t,0,4);
 			recommendedIdent.Bgl = BitMath.Unpack(t,5,31);
 			recommendedRegion.Bgl = (int)BitMath.Unpack(BitConverter.ToUInt32(rawdata,16),0,10);
 			// Floats from 20: theta, rho in meters, course, distance in meters or time in minutes,

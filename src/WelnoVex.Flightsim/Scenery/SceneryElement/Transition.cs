@@ -128,8 +128,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			{
 				if(el is DMEArc)
 				{
-					DMEArc d = (DMEArc)el;
-					xml.Include(d.Code(compileVersion,fileType));
+					xml.Include(el.Code(compileVersion,fileType));
 				}
 			}
 			xml.Include("<TransitionLegs>");
@@ -137,8 +136,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			{
 				if(el is Leg)
 				{
-					Leg l = (Leg)el;
-					xml.Include(l.Code(compileVersion,fileType));
+					xml.Include(el.Code(compileVersion,fileType));
 				}
 			}
 			xml.CloseElement("TransitionLegs");
@@ -157,7 +155,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			// Bits 0 to 4 hold the fix type and bits 5 to 31 hold the fix ident, in the same
 			// DWORD.
 			int t = BitConverter.ToInt32(rawdata,8);
-			fixType = (FixType)(int)BitMath.Unpack(t,0,4);
+			fixType = (FixType)BitMath.Unpack(t,0,4);
 			fixIdent.Bgl = BitMath.Unpack(BitConverter.ToUInt32(rawdata,8),5,31);
 			// Same packing as in waypoints: region in bits 0 to 10 and airport ident in bits 11 to
 			// 31.
@@ -200,8 +198,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			// 175.
 			for(int i=0;i<legCount;i++)
 			{
-				Leg l = new Leg(String.Empty,SceneryObjectType.TransitionLeg,ByteArray.Get(rawdata,pos,size),this.offset + pos,this);
-				items.Add(l);
+				items.Add(new Leg(String.Empty,SceneryObjectType.TransitionLeg,ByteArray.Get(rawdata,pos,size),this.offset + pos,this));
 				pos+= size;
 			}
 		}
