@@ -52,7 +52,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 		/*------------------------------------------------------------------------------------------------*/
 		public override ObjectDraw Draw()
 		{
-			return (base.Draw ());
+			return base.Draw();
 		}
 	
 	/*------------------------------------------------------------------------------------------------*/
@@ -66,15 +66,15 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			uint t = BitConverter.ToUInt32(rawdata, 4);
 			// Bits 0 to 10 of the second word hold the region and bits 11 to 31 hold the airport
 			// identifier.
-			int region = (int)BitMath.Unpack(t, 0, 10);
-			uint ap = BitMath.Unpack(t, 11, 31);
+			int regionCode = (int)BitMath.Unpack(t, 0, 10);
+			uint airportCode = BitMath.Unpack(t, 11, 31);
 			// The radial is read as an int and stored in a float field, so fractional radials are
 			// never decoded.
 			radial = BitConverter.ToInt32(rawdata, 8);
-			distance.Meters = (double)BitConverter.ToSingle(rawdata, 12);
+			distance.Meters = BitConverter.ToSingle(rawdata, 12);
 
-			this.region.Bgl = region;
-			airportIdent.Bgl = ap;
+			region.Bgl = regionCode;
+			airportIdent.Bgl = airportCode;
 		}
 		/*************************************************************************************************
 		 *  PROPERTIES

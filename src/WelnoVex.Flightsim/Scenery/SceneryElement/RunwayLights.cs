@@ -57,7 +57,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
     /*------------------------------------------------------------------------------------------------*/
         public override ObjectDraw Draw()
         {
-            throw (new Exception("The method or operation is not implemented."));
+            throw new Exception("The method or operation is not implemented.");
         }
     /*------------------------------------------------------------------------------------------------*/
         public override void Decompile(byte[] rawdata)

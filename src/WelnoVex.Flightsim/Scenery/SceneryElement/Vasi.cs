@@ -70,9 +70,9 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			this.vasiLocation = (VasiLocation)BitConverter.ToInt16(rawdata, 0);
 			this.getNames();
 			this.vasiType = (VasiType)BitConverter.ToInt16(rawdata, 6);
-			this.biasX.Meters = (double)BitConverter.ToSingle(rawdata, 8);
-			this.biasZ.Meters = (double)BitConverter.ToSingle(rawdata, 12);
-			this.spacing.Meters = (double)BitConverter.ToSingle(rawdata, 16);
+			this.biasX.Meters = BitConverter.ToSingle(rawdata, 8);
+			this.biasZ.Meters = BitConverter.ToSingle(rawdata, 12);
+			this.spacing.Meters = BitConverter.ToSingle(rawdata, 16);
 			this.pitch = BitConverter.ToSingle(rawdata, 20);
 		}
 
