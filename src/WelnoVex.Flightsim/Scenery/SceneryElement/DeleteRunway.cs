@@ -90,7 +90,6 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
         /// </summary>
         public override void Decompile(byte[] rawdata)
         {
-            Flags tempFlags = new Flags();
             
         }
 

@@ -9,7 +9,7 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 {
 	/// <summary>
 	/// Sets up the layout and display of markings on the runway. If 
-	/// <c>noNumbers</c> is set then a Runway Number will not be placed to the start and 
+	/// <c>ident</c> is not set then a Runway Number will not be placed to the start and 
 	/// end of the runway, otherwise they are placed here.<br></br>
 	/// If this subrecord isnt included then the Flight Sim defaults will apply.
 	/// </summary>

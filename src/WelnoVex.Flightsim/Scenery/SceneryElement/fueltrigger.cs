@@ -65,7 +65,6 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			this.loadChildren();
 		}
 
-		//virtual
 		protected override void loadChildren() 
 		{
 			base.loadChildren ();
@@ -73,43 +72,42 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			this.treeOrder = "BiasVertex";
 		}
 
-		//virtual
 		public override string Code(FSVersion compileVersion, FileType fileType)
 		{
-			bool theOutput = false;
+			bool hasFuel = false;
             XmlCode returnVal = new XmlCode(false);
             #region Services
 			if (this.av073 != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "73", false);
                 returnVal.CloseElement("availability", this.av073.ToString());
 			}
 			if (this.av087 != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "87", false);
                 returnVal.CloseElement("availability", this.av087.ToString());
 			}
 			if (this.av100 != 0)
 			{		
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "100", false);
                 returnVal.CloseElement("availability", this.av100.ToString());
 			}
 			if (this.av130 != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "130", false);
                 returnVal.CloseElement("availability", this.av130.ToString());
 			}
 			if (this.av145 != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "145", false);
                 returnVal.CloseElement("availability", this.av145.ToString());
@@ -117,56 +115,56 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
 			if (this.mogas != 0)
 			{
 
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "MOGAS", false);
                 returnVal.CloseElement("availability", this.mogas.ToString());
 			}
 			if (this.jet != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "JET", false);
                 returnVal.CloseElement("availability", this.jet.ToString());
 			}
 			if (this.jeta != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "JETA", false);
                 returnVal.CloseElement("availability", this.jeta.ToString());
 			}
 			if (this.jeta1 != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "JETA1", false);
                 returnVal.CloseElement("availability", this.jeta1.ToString());
 			}
 			if (this.jetap != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "JETAP", false);
                 returnVal.CloseElement("availability", this.jetap.ToString());
 			}
 			if (this.jetb != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "JETB", false);
                 returnVal.CloseElement("availability", this.jetb.ToString());
 			}
 			if (this.jet4 != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "JET4", false);
                 returnVal.CloseElement("availability", this.jet4.ToString());
 			}
 			if (this.jet5 != 0)
 			{
-				theOutput = true;
+				hasFuel = true;
                 returnVal.OpenElement("Fuel");
                 returnVal.Attribute("type", "JET5", false);
                 returnVal.CloseElement("availability", this.jet5.ToString());
@@ -178,12 +176,11 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
                 returnVal.Include(theChild.Code(compileVersion, fileType));
             }
 			// When every fuel is zero, nothing is returned, even if vertices exist. This holds
-			// because only the fuel blocks set theOutput.
-			if (! theOutput) return string.Empty;
+			// because only the fuel blocks set hasFuel.
+			if (! hasFuel) return string.Empty;
             return returnVal.Output;
 		}
 
-		//virtual
 		public override ObjectDraw Draw()
 		{
 			return base.Draw();

@@ -50,7 +50,6 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
             this.compiler = FSCompiler.BGLComp;
         }
 
-        //virtual
         public override string Code(FSVersion compileVersion, FileType fileType)
         {
             XmlCode returnVal = new XmlCode(false);
@@ -84,7 +83,6 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
             
         }
 
-        //virtual
         public override ObjectDraw Draw()
         {
             return base.Draw();
@@ -108,7 +106,6 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
             this.name = "Route " + this.routeName;
             //next
             uint x = BitConverter.ToUInt32(rawdata, 9);
-            BitMath.Unpack(x, 0, 2);
             // Bits 0 to 2 of the first waypoint word hold the waypoint type, and bits 5 to 31 hold
             // the packed ident.
             this.nextType = (RouteNextPrevType)BitMath.Unpack(x, 0, 2);
@@ -120,7 +117,6 @@ namespace WelnoVex.Flightsim.Scenery.SceneryElement
             this.nextAltMinimum.Meters = BitConverter.ToSingle(rawdata, 17);
             //prev
             x = BitConverter.ToUInt32(rawdata, 21);
-            BitMath.Unpack(x, 0, 2);
             this.prevType = (RouteNextPrevType)BitMath.Unpack(x, 0, 2);
             this.prevIdent.Bgl = BitMath.Unpack(x, 5, 31);
             x = BitConverter.ToUInt32(rawdata, 25);
