@@ -148,8 +148,8 @@ namespace WelnoVex.Flightsim.Common
             bottomLeft.Latitude.Decimal = bottomRight.Latitude.Decimal;
             bottomLeft.Longitude.Decimal = topLeft.Longitude.Decimal;
 
-            double dim1 = FSMath.Distance(topLeft, topRight); // The length between the top-left fix and the bottom-right fix mapped onto the top left fix
-            double dim2 = FSMath.Distance(topLeft, bottomLeft); // The length between the top-left fix and the bottom-right fix mapped onto the bottom right fix
+            double dim1 = FSMath.Distance(topLeft, topRight); // The length of the top edge
+            double dim2 = FSMath.Distance(topLeft, bottomLeft); // The length of the left edge
 
             // Area in square meters as a flat rectangle of great-circle side lengths.
             return dim1 * dim2;
